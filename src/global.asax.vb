@@ -1,0 +1,75 @@
+Imports System
+Imports System.ComponentModel
+Imports System.Web
+Imports System.Web.SessionState
+
+''' <summary>
+''' Application class. Every event handler is empty, so no application or session state is prepared
+''' here.
+''' </summary>
+Public Class [Global]
+    Inherits System.Web.HttpApplication
+
+#Region " Web フォーム デザイナ生成コード "
+
+    ''' <summary>
+    ''' InitializeComponent only creates the components container.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+
+        'この呼び出しは Web フォーム デザイナで必要です。
+        InitializeComponent()
+
+    End Sub
+
+    '注意: 以下のプロシージャは Web フォーム デザイナで必要です。
+    'デザイナを使用して変更してください。コード エディタは使用しないでください。
+    Private components As System.ComponentModel.IContainer
+
+    '''<summary>
+    ''' デザイナに必要なメソッド - コード エディタを使用してこのメソッドの内容を変更しないで
+    '''ください。
+    '''</summary>
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        components = New System.ComponentModel.Container
+    End Sub
+
+#End Region
+
+    Sub Application_Start(ByVal sender As Object, ByVal e As EventArgs)
+        ' アプリケーションが始動したら開始します。
+    End Sub
+
+    Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
+        ' セッションが始動したら開始します。
+
+    End Sub
+
+    Sub Application_BeginRequest(ByVal sender As Object, ByVal e As EventArgs)
+        ' 要求が行われている各時点で実行されます。
+
+    End Sub
+
+    Sub Application_AuthenticateRequest(ByVal sender As Object, ByVal e As EventArgs)
+        ' 安全なアプリケーションの場合、ユーザーが承認されるたびに実行されます。
+
+    End Sub
+
+    Sub Application_Error(ByVal sender As Object, ByVal e As EventArgs)
+        ' エラーが発生すると実行されます。
+
+    End Sub
+
+    Sub Session_End(ByVal sender As Object, ByVal e As EventArgs)
+        ' セッションが終了するごとに実行されます。
+
+    End Sub
+
+    Sub Application_End(ByVal sender As Object, ByVal e As EventArgs)
+        ' アプリケーションが終了するごとに実行されます。
+
+    End Sub
+
+End Class
