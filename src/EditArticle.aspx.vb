@@ -86,8 +86,8 @@ Public Class EditArticle
                 Me.EditorType = Request.Item("type").Trim
             End If
         End If
-        btnPost.Value = MSG_POST
-        btnSend.Value = MSG_SEND_TRACKBACK
+        btnPost.Value = Messages.MSG_POST
+        btnSend.Value = Messages.MSG_SEND_TRACKBACK
         Call initLabel()
 
         ' initEditor must run before javascriptBlock is built below, because it turns any unknown
@@ -109,7 +109,7 @@ Public Class EditArticle
         ' until then.
         btnSend.Attributes.Add("onclick", "if(document.getElementById(""edtID"").value==0){alert(str12);return false};")
 
-        Me.PageTitle = Me.BlogTitle & MSG_TITLE_SEPARATOR & MSG_EDIT_ARTICLE
+        Me.PageTitle = Me.BlogTitle & Messages.MSG_TITLE_SEPARATOR & Messages.MSG_EDIT_ARTICLE
         ' Fields are filled only on the first request. On postback they keep the values the user
         ' posted.
         If Not IsPostBack Then
@@ -189,7 +189,7 @@ Public Class EditArticle
     ''' <summary>
     ''' Joins the article's tag names into the tag edit field. Nothing gives an empty field.
     ''' </summary>
-    Private Sub initTagsEdit(ByVal tags() As WSORM.TTag)
+    Private Sub initTagsEdit(ByVal tags() As TTag)
         Dim sTags As String = ""
         If Not tags Is Nothing Then
             Dim d As TTag
@@ -219,8 +219,8 @@ Public Class EditArticle
             Me.EditorType = "normal"
             Dim ubbInput As UbbInputPanel
             ubbInput = CType(Me.LoadControl("UbbInputPanel.ascx"), UbbInputPanel)
-            ubbInput.LabelTextHtmlTags = MSG_HTML_TAGS
-            ubbInput.LabelTextUbbCodes = MSG_UBB_CODES
+            ubbInput.LabelTextHtmlTags = Messages.MSG_HTML_TAGS
+            ubbInput.LabelTextUbbCodes = Messages.MSG_UBB_CODES
             Me.PlaceHolderHtmlUbb.Controls.Add(ubbInput)
 
             txaContent.Attributes.Add("onchange", "GetActiveText(this.id);")
@@ -232,36 +232,36 @@ Public Class EditArticle
 
 #Region "AutoSavePanel"
     Private Sub initAutoSavePanel()
-        AutoSavePanel1.HintEmptyContent = MSG_EMPTY_CONTENT
-        AutoSavePanel1.HintRestoreConfirm = MSG_AUTO_SAVE_RESTOR_CONFIRM
-        AutoSavePanel1.HintDraftIsRestored = MSG_RESTORED
-        AutoSavePanel1.HintRestore = MSG_RESTORE
-        AutoSavePanel1.HintSecondToSave = MSG_AUTO_SAVE_AFTER_SECONDS
-        AutoSavePanel1.HintSaving = MSG_SAVING
-        AutoSavePanel1.HintSave = MSG_SAVE
-        AutoSavePanel1.HintView = MSG_VIEW
+        AutoSavePanel1.HintEmptyContent = Messages.MSG_EMPTY_CONTENT
+        AutoSavePanel1.HintRestoreConfirm = Messages.MSG_AUTO_SAVE_RESTOR_CONFIRM
+        AutoSavePanel1.HintDraftIsRestored = Messages.MSG_RESTORED
+        AutoSavePanel1.HintRestore = Messages.MSG_RESTORE
+        AutoSavePanel1.HintSecondToSave = Messages.MSG_AUTO_SAVE_AFTER_SECONDS
+        AutoSavePanel1.HintSaving = Messages.MSG_SAVING
+        AutoSavePanel1.HintSave = Messages.MSG_SAVE
+        AutoSavePanel1.HintView = Messages.MSG_VIEW
     End Sub
 #End Region
 
 #Region "initLabel"
     Private Sub initLabel()
-        LabelTitle.Text = MSG_TITLE
-        LabelCategory.Text = MSG_CATEGORY
-        LabelUser.Text = MSG_SAVE
-        LabelArticleLevel.Text = MSG_TYPE
-        LabelPostTime.Text = MSG_POSTTIME
-        LabelTags.Text = MSG_TAGS
-        LabelAlias.Text = MSG_ALIAS
+        LabelTitle.Text = Messages.MSG_TITLE
+        LabelCategory.Text = Messages.MSG_CATEGORY
+        LabelUser.Text = Messages.MSG_USER
+        LabelArticleLevel.Text = Messages.MSG_TYPE
+        LabelPostTime.Text = Messages.MSG_POSTTIME
+        LabelTags.Text = Messages.MSG_TAGS
+        LabelAlias.Text = Messages.MSG_ALIAS
         LabelFileType.Text = BlogConfig.STATIC_TYPE
-        LabelIntro.Text = MSG_EXCERPT
-        LabelContent.Text = MSG_CONTENT
+        LabelIntro.Text = Messages.MSG_EXCERPT
+        LabelContent.Text = Messages.MSG_CONTENT
     End Sub
 #End Region
 
 #Region "initTags"
     Private Sub initTags()
         Dim tm As New TagManager()
-        Dim tags() As WSORM.TTag
+        Dim tags() As TTag
         tags = tm.GetTags()
         Dim sTags As New Text.StringBuilder()
         Dim d As TTag
@@ -274,7 +274,7 @@ Public Class EditArticle
             End If
         Next
         TagsInputPannel1.Tags = sTags.ToString
-        TagsInputPannel1.HintDisplayTags = MSG_SHOW_USED_TAGS
+        TagsInputPannel1.HintDisplayTags = Messages.MSG_SHOW_USED_TAGS
     End Sub
 #End Region
 
@@ -293,8 +293,8 @@ Public Class EditArticle
     Private Sub initCategories(ByVal article As PageArticle)
         Dim cm As New CategoryManager()
 
-        Dim categories() As WSORM.TCategory = cm.GetOrderedCategories
-        Dim categ As WSORM.TCategory
+        Dim categories() As TCategory = cm.GetOrderedCategories
+        Dim categ As TCategory
 
         cmbCate.Items.Clear()
         ' Blank entry with value 0. checkArticleInfo rejects 0, so a category must be picked
@@ -322,8 +322,8 @@ Public Class EditArticle
         cmbArticleLevel.Items.Clear()
         ' The stored level is the array index, so the order of ARTICLE_TYPE_NAMES fixes the
         ' meaning of each saved level number.
-        For i = 0 To ARTICLE_TYPE_NAMES.Length - 1
-            Dim s As String = ARTICLE_TYPE_NAMES(i)
+        For i = 0 To Messages.ARTICLE_TYPE_NAMES.Length - 1
+            Dim s As String = Messages.ARTICLE_TYPE_NAMES(i)
             Dim li As New System.Web.UI.WebControls.ListItem(s, i.ToString)
             If article.Level = i Then
                 li.Selected = True
@@ -342,8 +342,8 @@ Public Class EditArticle
         cmbUser.Items.Clear()
 
         Dim um As New UserManager()
-        Dim users() As WSORM.TUser = um.GetUsers()
-        Dim user As WSORM.TUser
+        Dim users() As TUser = um.GetUsers()
+        Dim user As TUser
 
         For Each user In users
             If Not IsNothing(user) Then
@@ -429,11 +429,11 @@ Public Class EditArticle
         sb.Append(ControlChars.NewLine)
         sb.Append("")
         sb.Append(ControlChars.NewLine)
-        sb.Append("	var str10=""" & MSG_NO_EMPTY_CATEGORY & """;")
+        sb.Append("	var str10=""" & Messages.MSG_NO_EMPTY_CATEGORY & """;")
         sb.Append(ControlChars.NewLine)
-        sb.Append("	var str11=""" & MSG_NO_EMPTY_CONTENT & """;")
+        sb.Append("	var str11=""" & Messages.MSG_NO_EMPTY_CONTENT & """;")
         sb.Append(ControlChars.NewLine)
-        sb.Append("	var str12=""" & MSG_SEND_TRACKBACK_AFTER_POST & """;")
+        sb.Append("	var str12=""" & Messages.MSG_SEND_TRACKBACK_AFTER_POST & """;")
         sb.Append(ControlChars.NewLine)
         sb.Append("	function checkArticleInfo(){")
         sb.Append(ControlChars.NewLine)
@@ -595,12 +595,12 @@ Public Class EditArticle
 
 #Region "initUploadFileDialog"
     Private Sub initUploadFileDialog()
-        UploadFileDialog1.Title = MSG_UPLOAD_FILE
-        UploadFileDialog1.ButtonTextUpload = MSG_UPLOAD_FILE
-        UploadFileDialog1.HintAutoRename = MSG_AUTO_RENAME_UPLOADED_FILE
-        UploadFileDialog1.ButtonTextSubmit = MSG_POST
-        UploadFileDialog1.ButtonTextReset = MSG_RESET
-        UploadFileDialog1.HintUploading = MSG_UPLOADING
+        UploadFileDialog1.Title = Messages.MSG_UPLOAD_FILE
+        UploadFileDialog1.ButtonTextUpload = Messages.MSG_UPLOAD_FILE
+        UploadFileDialog1.HintAutoRename = Messages.MSG_AUTO_RENAME_UPLOADED_FILE
+        UploadFileDialog1.ButtonTextSubmit = Messages.MSG_POST
+        UploadFileDialog1.ButtonTextReset = Messages.MSG_RESET
+        UploadFileDialog1.HintUploading = Messages.MSG_UPLOADING
     End Sub
 #End Region
 

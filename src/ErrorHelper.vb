@@ -28,3 +28,11 @@ Public Class ErrorHelper
 
 
 End Class
+
+''' <summary>
+''' Indexes into BlogMessages.ERROR_MESSAGES, for pages that name their errors.
+''' </summary>
+Public Enum ErrorType
+    NoRights = 6
+    SYSTEMERROR = 12
+End Enum
