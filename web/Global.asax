@@ -1,0 +1,1 @@
+<%@ Application Inherits="com.galrefen.WSBLog.Global" Language="C#" %>
