@@ -551,6 +551,7 @@ Public Class TArticle
         Me.ViewNums = source.ViewNums
         Me.TrackbackNums = source.TrackbackNums
         Me.Alias = source.Alias
+        Me.IsTop = source.IsTop
 
 
         Return True

@@ -180,6 +180,7 @@ Friend Class PageCommentManager
 			If pm.Register(tmpUser, CurrentUser, blnMustChangePassword, errMessage) Then
 				Response.Clear()
 				strResponse = "RegisterSuccess"
+				c.AuthorID = tmpUser.ID
 			ElseIf blnMustChangePassword Then
 				Response.Clear()
 				Response.Write("UserExist")

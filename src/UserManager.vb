@@ -154,7 +154,7 @@ Public Class UserManager : Inherits BusinessRulesBase
         Return result
     End Function
 
-    Public Function Register(ByVal newUser As TUser, ByVal currentUser As TUser, ByVal userNameExist As Boolean) As Boolean
+    Public Function Register(ByVal newUser As TUser, ByVal currentUser As TUser, ByRef userNameExist As Boolean) As Boolean
         userNameExist = False
         Dim username As String = Replace(newUser.Name.Trim, "'", "''")
         Dim clause As String = "[Name]='" & username & "'"
