@@ -1,0 +1,111 @@
+Imports System.IO
+
+''' <summary>The acts of Cmd.aspx, driven over HTTP as the blog's forms and links send them.</summary>
+<Collection("blog")>
+Public Class CmdTests
+    Private ReadOnly blog As BlogServer
+
+    Public Sub New(ByVal blog As BlogServer)
+        Me.blog = blog
+    End Sub
+
+    Private Function NewArticle(ByVal title As String, ByVal cate As Integer) As Integer
+        Return CInt(blog.Exec("INSERT INTO blog_Article (log_CateID, log_AuthorID, log_Level, log_Title, log_Intro, log_Content, log_PostTime, log_CommNums, log_ViewNums, log_TrackbackNums, log_Tag, log_IsTop) VALUES (@p0, 1, 4, @p1, 'intro', 'content', '2026-12-01 10:00:00', 0, 0, 0, '', 0); SELECT last_insert_rowid()", cate, title))
+    End Function
+
+    Private Function NewCategory(ByVal name As String) As Integer
+        Return CInt(blog.Exec("INSERT INTO blog_Category (cate_Name, cate_Order, cate_Count, cate_ParentID) VALUES (@p0, '1', 0, 0); SELECT last_insert_rowid()", name))
+    End Function
+
+    Private Function Comment(ByVal client As Net.Http.HttpClient, ByVal id As Integer, ByVal text As String, Optional ByVal verify As String = "") As String
+        Return client.Post("Cmd.aspx?act=cmt", "ID", "0", "inpID", id.ToString(), "inpName", "visitor", "inpArticle", text,
+                           "inpEmail", "v@example.com", "inpHomepage", "", "inpVerify", verify, "chkLogin", "0", "chkReg", "0", "inpPass", "").Content.ReadAsStringAsync().Result
+    End Function
+
+    Private Sub SetVerify(ByVal enabled As Boolean)
+        File.WriteAllText(Path.Combine(blog.Root, "blogconfig.xml"), "<?xml version=""1.0"" encoding=""utf-8""?><BlogConfiguration><COMMENT_VERIFY_ENABLE>" & enabled.ToString().ToLower() & "</COMMENT_VERIFY_ENABLE></BlogConfiguration>")
+        Threading.Thread.Sleep(1100)
+    End Sub
+
+    <Fact>
+    Public Sub GuestCommentIsStoredShownAndRefusedTwiceOrWithAWrongCode()
+        Dim id As Integer = NewArticle("Commented", NewCategory("cmt"))
+        Dim client = blog.Client()
+        SetVerify(False)
+        Try
+            Assert.Equal("OK", Comment(client, id, "A kind word " & id))
+            Assert.Equal("same", Comment(client, id, "A kind word " & id))
+            Assert.Contains("A kind word " & id, client.Text("View.aspx?id=" & id))
+            Assert.Contains("A kind word " & id, File.ReadAllText(Path.Combine(blog.Root, "INCLUDE/comments.asp")))
+            Assert.Equal(1L, blog.Exec("SELECT log_CommNums FROM blog_Article WHERE log_ID=@p0", id))
+        Finally
+            SetVerify(True)
+        End Try
+        client.Text("View.aspx?id=" & id)
+        Assert.Equal("inpVerify", Comment(client, id, "Wrong code", "0000"))
+    End Sub
+
+    <Fact>
+    Public Sub TrackbackIsStoredOnceAndCommentsHaveAFeed()
+        Dim id As Integer = NewArticle("Tracked", NewCategory("tb"))
+        Dim client = blog.Client()
+        Dim ping As String() = {"url", "http://example.com/a", "title", "A", "blog_name", "Far", "excerpt", "about it"}
+        Assert.Contains("<error>0</error>", client.Post("Cmd.aspx?act=tb&id=" & id, ping).Content.ReadAsStringAsync().Result)
+        Assert.Contains("repetition", client.Post("Cmd.aspx?act=tb&id=" & id, ping).Content.ReadAsStringAsync().Result)
+        Assert.Equal(1L, blog.Exec("SELECT COUNT(*) FROM blog_TrackBack WHERE log_ID=@p0", id))
+        blog.Exec("INSERT INTO blog_Comment (log_ID, comm_AuthorID, comm_Author, comm_Content, comm_Email, comm_PostTime) VALUES (@p0, 0, 'reader', 'Feed me', 'r@example.com', '2026-12-02 10:00:00'); UPDATE blog_Article SET log_CommNums=1 WHERE log_ID=@p0", id)
+        Assert.Contains("Feed me", client.Text("Cmd.aspx?act=rss&id=" & id))
+    End Sub
+
+    <Fact>
+    Public Sub AdminActsNeedRights()
+        Dim answer = blog.Client().GetAsync("Cmd.aspx?act=ArticleDel&id=1").Result
+        Assert.Contains("ADMIN/Error.aspx?errorid=6", answer.Headers.Location.ToString())
+    End Sub
+
+    <Fact>
+    Public Sub DeleteArticleTakesItsCommentsAndTagLinks()
+        Dim id As Integer = NewArticle("Doomed", NewCategory("del"))
+        blog.Exec("INSERT INTO blog_Comment (log_ID, comm_Author, comm_Content) VALUES (@p0, 'x', 'y'); INSERT INTO blog_TagArticle (tag_ID, log_ID) VALUES (1, @p0)", id)
+        Dim answer = blog.Admin().GetAsync("Cmd.aspx?act=ArticleDel&id=" & id).Result
+        Assert.EndsWith("ADMIN/Admin.aspx?act=ArticleMng", answer.Headers.Location.ToString())
+        Assert.Equal(0L, blog.Exec("SELECT (SELECT COUNT(*) FROM blog_Article WHERE log_ID=@p0) + (SELECT COUNT(*) FROM blog_Comment WHERE log_ID=@p0) + (SELECT COUNT(*) FROM blog_TagArticle WHERE log_ID=@p0)", id))
+    End Sub
+
+    <Fact>
+    Public Sub CategoryWithArticlesIsKeptAndAnEmptyOneGoes()
+        Dim full As Integer = NewCategory("full")
+        NewArticle("Keeps it", full)
+        Dim admin = blog.Admin()
+        Dim refused = admin.GetAsync("Cmd.aspx?act=CategoryDel&id=" & full).Result.Headers.Location.ToString()
+        Assert.Contains(Uri.EscapeDataString(New BlogMessages().ERROR_MESSAGES(13)).ToLower(), refused.ToLower())
+        Dim empty As Integer = NewCategory("empty")
+        admin.GetAsync("Cmd.aspx?act=CategoryDel&id=" & empty).Wait()
+        Assert.Equal(1L, blog.Exec("SELECT COUNT(*) FROM blog_Category WHERE cate_ID=@p0", full))
+        Assert.Equal(0L, blog.Exec("SELECT COUNT(*) FROM blog_Category WHERE cate_ID=@p0", empty))
+    End Sub
+
+    <Fact>
+    Public Sub SeveralCommentsAndArticlesAtOnce()
+        Dim cate As Integer = NewCategory("from")
+        Dim target As Integer = NewCategory("to")
+        Dim a As Integer = NewArticle("One", cate), b As Integer = NewArticle("Two", cate)
+        blog.Exec("INSERT INTO blog_Comment (log_ID, comm_Author, comm_Content) VALUES (@p0, 'x', 'first'), (@p0, 'x', 'second')", a)
+        Dim ids As Long() = {CLng(blog.Exec("SELECT MIN(comm_ID) FROM blog_Comment WHERE log_ID=@p0", a)), CLng(blog.Exec("SELECT MAX(comm_ID) FROM blog_Comment WHERE log_ID=@p0", a))}
+        Dim admin = blog.Admin()
+        admin.Post("Cmd.aspx?act=MutiComment", "selAnnounce", ids(0) & ";" & a, "selAnnounce", ids(1) & ";" & a, "edtdelete", "1")
+        Assert.Equal(0L, blog.Exec("SELECT COUNT(*) FROM blog_Comment WHERE log_ID=@p0", a))
+        admin.Post("Cmd.aspx?act=MutiArticle", "selAnnounce", a.ToString(), "selAnnounce", b.ToString(), "edtcate", target.ToString(), "edtlevel", "-1", "edttop", "2")
+        Assert.Equal(2L, blog.Exec("SELECT COUNT(*) FROM blog_Article WHERE log_CateID=@p0 AND log_Level=4", target))
+    End Sub
+
+    <Fact>
+    Public Sub RebuildWritesFeedsAndFragments()
+        NewArticle("Rebuilt", NewCategory("rebuild"))
+        Assert.Equal(New BlogMessages().MSG_REBUILD_SUCCESS, blog.Admin().Text("Cmd.aspx?act=BlogReBuild"))
+        For Each name As String In {"rss.xml", "atom.xml", "sitemap.xml", "INCLUDE/catalog.asp", "INCLUDE/previous.asp", "CACHE/blogindex.cache"}
+            Assert.True(File.Exists(Path.Combine(blog.Root, name)), name)
+        Next
+        Assert.Contains("Rebuilt", File.ReadAllText(Path.Combine(blog.Root, "rss.xml")))
+    End Sub
+End Class
