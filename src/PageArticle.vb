@@ -825,8 +825,8 @@ Public Class PageArticle
             End If
 
             Dim result As String = BlogContext.GlobalCache.TemplateArticleNavbarR
-            result = Replace(result, "<#article/nav_l/url#>", NextArticleUrl)
-            result = Replace(result, "<#article/nav_l/name#>", NextArticleName)
+            result = Replace(result, "<#article/nav_r/url#>", NextArticleUrl)
+            result = Replace(result, "<#article/nav_r/name#>", NextArticleName)
             Return result
         End Get
     End Property

@@ -426,7 +426,7 @@ Public Class PageArticleList
         If bi Is Nothing Then
             bi = New BlogIndex
         End If
-        Dim strFileName As String = IO.Path.Combine(BlogPath, "CACHE/" & getFileNameTime(bi.CreateTime) & "_default_page_" & intPage.ToString & ".html")
+        Dim strFileName As String = IO.Path.Combine(BlogPath, "CACHE/" & getFileNameTime(bi.CreateTime) & "_default_" & articleExportType.ToString & "_page_" & intPage.ToString & ".html")
         ' This is the only builder that sets _currentPage before the cache check. On a hit in the
         ' other builders, the list fields keep their defaults and only Html is set.
         Me._currentPage = intPage

@@ -31,7 +31,7 @@ Public Class PageUserManager
 		Response.Cookies("username").Value = ""
 		Response.Cookies("password").Value = ""
 		
-		Response.Write("<script language=""JavaScript"" src=""" & Me.Page.BlogRootUrl & "script/common.js"" type=""text/javascript""></script>")
+		Response.Write("<script language=""JavaScript"" src=""" & Me.Page.BlogRootUrl & "SCRIPT/common.js"" type=""text/javascript""></script>")
 		Response.Write("<script language=""JavaScript"" type=""text/javascript"">")
 		Response.Write("SetCookie(""username"","""","""");")
 		Response.Write("SetCookie(""password"","""","""");")

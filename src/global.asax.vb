@@ -4,8 +4,8 @@ Imports System.Web
 Imports System.Web.SessionState
 
 ''' <summary>
-''' Application class. Every event handler is empty, so no application or session state is prepared
-''' here.
+''' Application class. Only Application_BeginRequest does anything: it joins article links to
+''' View.aspx. No application or session state is prepared here.
 ''' </summary>
 Public Class [Global]
     Inherits System.Web.HttpApplication
@@ -49,7 +49,12 @@ Public Class [Global]
 
     Sub Application_BeginRequest(ByVal sender As Object, ByVal e As EventArgs)
         ' 要求が行われている各時点で実行されます。
-
+        ' An article link <STATIC_DIRECTORY>/<id>.<STATIC_TYPE> (post/5.aspx) is served by View.aspx?id=<id>.
+        Dim cfg As BlogConfiguration = BlogConfiguration.LoadFromFile(Server.MapPath("~/blogconfig.xml"))
+        If cfg Is Nothing Then cfg = New BlogConfiguration
+        Dim m As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(Request.AppRelativeCurrentExecutionFilePath, _
+            "^~/" & Text.RegularExpressions.Regex.Escape(cfg.STATIC_DIRECTORY) & "/(\d+)\." & Text.RegularExpressions.Regex.Escape(cfg.STATIC_TYPE) & "$", Text.RegularExpressions.RegexOptions.IgnoreCase)
+        If m.Success Then Context.RewritePath("~/View.aspx", "", "id=" & m.Groups(1).Value)
     End Sub
 
     Sub Application_AuthenticateRequest(ByVal sender As Object, ByVal e As EventArgs)

@@ -22,4 +22,21 @@ Public Class CategoryTests
         Assert.True(cm.Del(empty.ID))
         Assert.False(cm.LoadInfoByID(empty.ID, New TCategory))
     End Sub
+
+    <Fact>
+    Public Sub TreeViewHoldsTopCategoriesWithChildrenAndGrandchildren()
+        Dim cm As New CategoryManager
+        Dim top As New TCategory With {.Name = "top"}
+        cm.Post(top)
+        Dim mid As New TCategory With {.Name = "mid", .ParentID = top.ID}
+        cm.Post(mid)
+        Dim leaf As New TCategory With {.Name = "leaf", .ParentID = mid.ID}
+        cm.Post(leaf)
+        Dim tree As TCategory() = cm.GetTreeViewCategories()
+        Assert.DoesNotContain(tree, Function(c) c.ID = mid.ID OrElse c.ID = leaf.ID)
+        Dim t As TCategory = Assert.Single(tree, Function(c) c.ID = top.ID)
+        Assert.Equal(mid.ID, Assert.Single(t.Childs).ID)
+        Assert.Equal(leaf.ID, Assert.Single(t.Childs(0).Childs).ID)
+        Assert.Empty(t.Childs(0).Childs(0).Childs)
+    End Sub
 End Class

@@ -49,6 +49,11 @@ Public Class TestDatabase
     Public Function Exec(ByVal query As String, ByVal ParamArray args As Object()) As Object
         Return Sql(File, query, args)
     End Function
+
+    ''' <summary>Runs one INSERT and returns the new row's key.</summary>
+    Public Function Insert(ByVal query As String, ByVal ParamArray args As Object()) As Integer
+        Return CInt(Sql(File, query & "; SELECT last_insert_rowid()", args))
+    End Function
 End Class
 
 ''' <summary>
