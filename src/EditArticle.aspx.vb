@@ -107,7 +107,7 @@ Public Class EditArticle
         btnPost.Attributes.Add("onclick", "return checkArticleInfo();")
         ' edtID holds 0 until the article has an id, and the trackback is blocked client-side
         ' until then.
-        btnSend.Attributes.Add("onclick", "if(document.getElementById(""edtID"").value==0){alert(str12);return false};")
+        btnSend.Attributes.Add("onclick", "if(document.getElementById('edtID').value==0){alert(str12);return false};")
 
         Me.PageTitle = Me.BlogTitle & Messages.MSG_TITLE_SEPARATOR & Messages.MSG_EDIT_ARTICLE
         ' Fields are filled only on the first request. On postback they keep the values the user
@@ -136,10 +136,10 @@ Public Class EditArticle
             Call initPostTimeEdit(article)
             Call initTagsEdit(article.ArticleTags)
 
-            ' Encoded so that markup in the article appears as text inside the textarea instead of
-            ' being parsed as page markup.
-            txaContent.Value = Server.HtmlEncode(article.Content)
-            txaIntro.Value = Server.HtmlEncode(article.Intro)
+            ' The textarea encodes its value when it renders, so markup in the article appears as
+            ' text inside it instead of being parsed as page markup.
+            txaContent.Value = article.Content
+            txaIntro.Value = article.Intro
 
             Call initCategories(article)
             Call initArticleLevels(article)

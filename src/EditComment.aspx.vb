@@ -71,7 +71,7 @@ Public Class EditComment
             inpName.Value = objComment.Author
             inpEmail.Value = objComment.Email
             inpHomepage.Value = objComment.Homepage
-            inpArticle.Value = Server.HtmlEncode(objComment.Content)
+            inpArticle.Value = objComment.Content
 
             btnPost.Value = Messages.MSG_POST
         End If

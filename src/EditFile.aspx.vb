@@ -43,7 +43,7 @@ Public Class EditFile
             If filepath.Length > 0 AndAlso IO.File.Exists(filepath) Then
                 content = TextFileHelper.LoadFromFile(filepath)
             End If
-            txaContent.Value = Server.HtmlEncode(content)
+            txaContent.Value = content
             btnPost.Value = Messages.MSG_POST
         End If
     End Sub

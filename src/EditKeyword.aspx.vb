@@ -112,7 +112,7 @@ Public Class EditKeyword
         End If
         If objKeywordMng.Post(objKeyword) Then
             edtID.Value = objKeyword.ID.ToString
-            Response.Redirect("Cmd.aspx?act=KeywordMng")
+            Response.Redirect("../Cmd.aspx?act=KeywordMng")
         Else
             ShowError(33)
         End If

@@ -28,6 +28,7 @@ Public Class PageArticleManager
             End If
         End If
         Dim p As New PageArticle(Me.BlogContext)
+        If id <> "0" Then p.LoadInfoByID(CInt(id))
         p.ID = CInt(id)
         p.CateID = CInt(cateID)
         p.AuthorID = CInt(authorID)

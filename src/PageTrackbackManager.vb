@@ -215,6 +215,7 @@ Friend Class PageTrackbackManager
             strm = hps.GetRequestStream()
             strm.Write(byData, 0, byData.Length)
             strm.Close()
+            hps.GetResponse().Close()
         End If
 
         Return True

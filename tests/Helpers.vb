@@ -79,6 +79,7 @@ Public Class BlogServer
         CopyTree(Path.Combine(RepoRoot, "web"), Root)
         Dim db As String = Path.Combine(Root, "App_Data/blog.db")
         If IO.File.Exists(db) Then IO.File.Delete(db)
+        If Directory.Exists(Path.Combine(Root, "CACHE")) Then Directory.Delete(Path.Combine(Root, "CACHE"), True)
         Run("start")
     End Sub
 

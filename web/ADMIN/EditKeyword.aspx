@@ -1,0 +1,13 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="com.galrefen.WSBLog.EditKeyword" %>
+<html>
+<head><meta http-equiv="Content-Type" content="text/html; charset=utf-8" /><title><%= PageTitle %></title></head>
+<body>
+<form id="Form1" method="post" runat="server">
+<input type="hidden" id="edtID" runat="server" />
+<p><asp:Label id="LabelName" runat="server" />: <input type="text" id="edtName" runat="server" /></p>
+<p><asp:Label id="LabelUrl" runat="server" />: <input type="text" id="edtUrl" runat="server" /></p>
+<p><asp:Label id="LabelIntro" runat="server" />: <input type="text" id="edtIntro" runat="server" /></p>
+<p><input type="submit" id="btnPost" runat="server" /></p>
+</form>
+</body>
+</html>
