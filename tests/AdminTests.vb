@@ -46,14 +46,10 @@ Public Class AdminTests
         Return blog.Admin().PostAsync("ADMIN/Upload.aspx", form).Result
     End Function
 
-    Private Function NewCategory(ByVal name As String) As Integer
-        Return CInt(blog.Exec("INSERT INTO blog_Category (cate_Name, cate_Order, cate_Count, cate_ParentID) VALUES (@p0, '1', 0, 0); SELECT last_insert_rowid()", name))
-    End Function
-
     <Fact>
     Public Sub ConsoleListsForTheAdministratorAndRefusesAVisitor()
         Assert.Contains("EditUser.aspx?id=1", blog.Admin().Text("ADMIN/Admin.aspx?act=UserMng"))
-        Assert.EndsWith("ADMIN/Error.aspx?errorid=6", blog.Client().GetAsync("ADMIN/Admin.aspx?act=UserMng").Result.Headers.Location.ToString())
+        Assert.EndsWith("ADMIN/Error.aspx?errorid=6", blog.Client().Location("ADMIN/Admin.aspx?act=UserMng"))
     End Sub
 
     <Fact>
@@ -66,7 +62,7 @@ Public Class AdminTests
     <Fact>
     Public Sub ArticleIsWrittenWithTagsShownAndEdited()
         Dim admin = blog.Admin()
-        Dim cate As Integer = NewCategory("writing")
+        Dim cate As Integer = blog.NewCategory("writing")
         Dim answer = Submit(admin, "ADMIN/EditArticle.aspx", "btnPost", "edtTitle", "Fresh words", "cmbCate", cate.ToString(),
                             "edtTag", "crimson, azure", "txaContent", "Body of <i>fresh</i> words", "txaIntro", "")
         Assert.EndsWith("ADMIN/Admin.aspx?act=ArticleMng", answer.Headers.Location.ToString())
@@ -86,7 +82,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub SendButtonPostsATrackbackToTheGivenUrl()
-        Dim id As Integer = CInt(blog.Exec("INSERT INTO blog_Article (log_CateID, log_AuthorID, log_Level, log_Title, log_Intro, log_Content, log_PostTime, log_CommNums, log_ViewNums, log_TrackbackNums, log_Tag, log_IsTop) VALUES (@p0, 1, 4, 'Pinging', 'intro', 'plain words', '2026-12-01 10:00:00', 0, 0, 0, '', 0); SELECT last_insert_rowid()", NewCategory("ping")))
+        Dim id As Integer = blog.NewArticle("Pinging", "plain words")
         Dim answer = Submit(blog.Admin(), "ADMIN/EditArticle.aspx?id=" & id, "btnSend", "edtTrackback", blog.Url & "Cmd.aspx?act=tb&id=" & id)
         Assert.Contains("Trackback OK!", answer.Content.ReadAsStringAsync().Result)
         Assert.Equal("Pinging", blog.Exec("SELECT tb_Title FROM blog_TrackBack WHERE log_ID=@p0", id))
@@ -95,7 +91,7 @@ Public Class AdminTests
     <Fact>
     Public Sub CategoryIsCreatedUnderAParentAndEdited()
         Dim admin = blog.Admin()
-        Dim parent As Integer = NewCategory("elder")
+        Dim parent As Integer = blog.NewCategory("elder")
         Dim answer = Submit(admin, "ADMIN/EditCategory.aspx", "btnPost", "edtName", "younger", "edtOrder", "3", "cmbParentCategory", parent.ToString())
         Assert.EndsWith("/Cmd.aspx?act=CategoryMng", answer.Headers.Location.ToString())
         Dim id As Integer = CInt(blog.Exec("SELECT cate_ID FROM blog_Category WHERE cate_Name='younger'"))
@@ -106,7 +102,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub CommentIsEdited()
-        Dim article As Integer = CInt(blog.Exec("INSERT INTO blog_Article (log_CateID, log_AuthorID, log_Level, log_Title, log_Content, log_PostTime) VALUES (@p0, 1, 4, 'Talked about', 'x', '2026-12-01 10:00:00'); SELECT last_insert_rowid()", NewCategory("talk")))
+        Dim article As Integer = blog.NewArticle("Talked about")
         Dim id As Integer = CInt(blog.Exec("INSERT INTO blog_Comment (log_ID, comm_AuthorID, comm_Author, comm_Content, comm_Email, comm_HomePage, comm_PostTime) VALUES (@p0, 0, 'reader', 'first thought', 'r@example.com', '', '2026-12-02 10:00:00'); SELECT last_insert_rowid()", article))
         Dim answer = Submit(blog.Admin(), "ADMIN/EditComment.aspx?id=" & id, "btnPost", "inpArticle", "second thought")
         Assert.EndsWith("ADMIN/Admin.aspx?act=CommentMng", answer.Headers.Location.ToString())
@@ -148,7 +144,7 @@ Public Class AdminTests
         Assert.Contains("&lt;p&gt;made &amp;amp; kept&lt;/p&gt;", admin.Text("ADMIN/EditFile.aspx?path=TEMPLATE/admin_made.html"))
         admin.GetAsync("ADMIN/EditFile.aspx?act=EditFile&Del=True&path=TEMPLATE/admin_made.html").Wait()
         Assert.False(IO.File.Exists(file))
-        Assert.EndsWith("errorid=6", admin.GetAsync("ADMIN/EditFile.aspx?path=../../etc/passwd").Result.Headers.Location.ToString())
+        Assert.EndsWith("errorid=6", admin.Location("ADMIN/EditFile.aspx?path=../../etc/passwd"))
     End Sub
 
     <Fact>
@@ -156,7 +152,7 @@ Public Class AdminTests
         Dim answer As String = Upload("note.txt", "hello file").Content.ReadAsStringAsync().Result
         Dim id As String = Regex.Match(answer, "parent\.uploadCallback\(\{ID:\d+,FileName:""[^""]*"",UBB:""\[UPLOAD=(\d+)\]""\}\)").Groups(1).Value
         Assert.Matches("^\d{17}\.txt$", CStr(blog.Exec("SELECT ul_FileName FROM blog_Upload WHERE ul_ID=@p0 AND ul_AuthorID=1", id)))
-        Dim down = blog.Client().GetAsync("Down.aspx?id=" & id).Result.Headers.Location.ToString()
+        Dim down = blog.Client().Location("Down.aspx?id=" & id)
         Assert.Equal("hello file", blog.Client().Text(down))
         Assert.Equal(1L, blog.Exec("SELECT ul_DownNum FROM blog_Upload WHERE ul_ID=@p0", id))
     End Sub

@@ -9,14 +9,6 @@ Public Class CmdTests
         Me.blog = blog
     End Sub
 
-    Private Function NewArticle(ByVal title As String, ByVal cate As Integer) As Integer
-        Return CInt(blog.Exec("INSERT INTO blog_Article (log_CateID, log_AuthorID, log_Level, log_Title, log_Intro, log_Content, log_PostTime, log_CommNums, log_ViewNums, log_TrackbackNums, log_Tag, log_IsTop) VALUES (@p0, 1, 4, @p1, 'intro', 'content', '2026-12-01 10:00:00', 0, 0, 0, '', 0); SELECT last_insert_rowid()", cate, title))
-    End Function
-
-    Private Function NewCategory(ByVal name As String) As Integer
-        Return CInt(blog.Exec("INSERT INTO blog_Category (cate_Name, cate_Order, cate_Count, cate_ParentID) VALUES (@p0, '1', 0, 0); SELECT last_insert_rowid()", name))
-    End Function
-
     Private Function Comment(ByVal client As Net.Http.HttpClient, ByVal id As Integer, ByVal text As String, Optional ByVal verify As String = "") As String
         Return client.Post("Cmd.aspx?act=cmt", "ID", "0", "inpID", id.ToString(), "inpName", "visitor", "inpArticle", text,
                            "inpEmail", "v@example.com", "inpHomepage", "", "inpVerify", verify, "chkLogin", "0", "chkReg", "0", "inpPass", "").Content.ReadAsStringAsync().Result
@@ -29,7 +21,7 @@ Public Class CmdTests
 
     <Fact>
     Public Sub GuestCommentIsStoredShownAndRefusedTwiceOrWithAWrongCode()
-        Dim id As Integer = NewArticle("Commented", NewCategory("cmt"))
+        Dim id As Integer = blog.NewArticle("Commented")
         Dim client = blog.Client()
         SetVerify(False)
         Try
@@ -47,7 +39,7 @@ Public Class CmdTests
 
     <Fact>
     Public Sub TrackbackIsStoredOnceAndCommentsHaveAFeed()
-        Dim id As Integer = NewArticle("Tracked", NewCategory("tb"))
+        Dim id As Integer = blog.NewArticle("Tracked")
         Dim client = blog.Client()
         Dim ping As String() = {"url", "http://example.com/a", "title", "A", "blog_name", "Far", "excerpt", "about it"}
         Assert.Contains("<error>0</error>", client.Post("Cmd.aspx?act=tb&id=" & id, ping).Content.ReadAsStringAsync().Result)
@@ -59,27 +51,25 @@ Public Class CmdTests
 
     <Fact>
     Public Sub AdminActsNeedRights()
-        Dim answer = blog.Client().GetAsync("Cmd.aspx?act=ArticleDel&id=1").Result
-        Assert.Contains("ADMIN/Error.aspx?errorid=6", answer.Headers.Location.ToString())
+        Assert.EndsWith("ADMIN/Error.aspx?errorid=6", blog.Client().Location("Cmd.aspx?act=ArticleDel&id=1"))
     End Sub
 
     <Fact>
     Public Sub DeleteArticleTakesItsCommentsAndTagLinks()
-        Dim id As Integer = NewArticle("Doomed", NewCategory("del"))
+        Dim id As Integer = blog.NewArticle("Doomed")
         blog.Exec("INSERT INTO blog_Comment (log_ID, comm_Author, comm_Content) VALUES (@p0, 'x', 'y'); INSERT INTO blog_TagArticle (tag_ID, log_ID) VALUES (1, @p0)", id)
-        Dim answer = blog.Admin().GetAsync("Cmd.aspx?act=ArticleDel&id=" & id).Result
-        Assert.EndsWith("ADMIN/Admin.aspx?act=ArticleMng", answer.Headers.Location.ToString())
+        Assert.EndsWith("ADMIN/Admin.aspx?act=ArticleMng", blog.Admin().Location("Cmd.aspx?act=ArticleDel&id=" & id))
         Assert.Equal(0L, blog.Exec("SELECT (SELECT COUNT(*) FROM blog_Article WHERE log_ID=@p0) + (SELECT COUNT(*) FROM blog_Comment WHERE log_ID=@p0) + (SELECT COUNT(*) FROM blog_TagArticle WHERE log_ID=@p0)", id))
     End Sub
 
     <Fact>
     Public Sub CategoryWithArticlesIsKeptAndAnEmptyOneGoes()
-        Dim full As Integer = NewCategory("full")
-        NewArticle("Keeps it", full)
+        Dim full As Integer = blog.NewCategory("full")
+        blog.NewArticle("Keeps it", cate:=full)
         Dim admin = blog.Admin()
-        Dim refused = admin.GetAsync("Cmd.aspx?act=CategoryDel&id=" & full).Result.Headers.Location.ToString()
+        Dim refused = admin.Location("Cmd.aspx?act=CategoryDel&id=" & full)
         Assert.Contains(Uri.EscapeDataString(New BlogMessages().ERROR_MESSAGES(13)).ToLower(), refused.ToLower())
-        Dim empty As Integer = NewCategory("empty")
+        Dim empty As Integer = blog.NewCategory("empty")
         admin.GetAsync("Cmd.aspx?act=CategoryDel&id=" & empty).Wait()
         Assert.Equal(1L, blog.Exec("SELECT COUNT(*) FROM blog_Category WHERE cate_ID=@p0", full))
         Assert.Equal(0L, blog.Exec("SELECT COUNT(*) FROM blog_Category WHERE cate_ID=@p0", empty))
@@ -87,9 +77,9 @@ Public Class CmdTests
 
     <Fact>
     Public Sub SeveralCommentsAndArticlesAtOnce()
-        Dim cate As Integer = NewCategory("from")
-        Dim target As Integer = NewCategory("to")
-        Dim a As Integer = NewArticle("One", cate), b As Integer = NewArticle("Two", cate)
+        Dim cate As Integer = blog.NewCategory("from")
+        Dim target As Integer = blog.NewCategory("to")
+        Dim a As Integer = blog.NewArticle("One", cate:=cate), b As Integer = blog.NewArticle("Two", cate:=cate)
         blog.Exec("INSERT INTO blog_Comment (log_ID, comm_Author, comm_Content) VALUES (@p0, 'x', 'first'), (@p0, 'x', 'second')", a)
         Dim ids As Long() = {CLng(blog.Exec("SELECT MIN(comm_ID) FROM blog_Comment WHERE log_ID=@p0", a)), CLng(blog.Exec("SELECT MAX(comm_ID) FROM blog_Comment WHERE log_ID=@p0", a))}
         Dim admin = blog.Admin()
@@ -101,11 +91,36 @@ Public Class CmdTests
 
     <Fact>
     Public Sub RebuildWritesFeedsAndFragments()
-        NewArticle("Rebuilt", NewCategory("rebuild"))
+        blog.NewArticle("Rebuilt")
         Assert.Equal(New BlogMessages().MSG_REBUILD_SUCCESS, blog.Admin().Text("Cmd.aspx?act=BlogReBuild"))
         For Each name As String In {"rss.xml", "atom.xml", "sitemap.xml", "INCLUDE/catalog.asp", "INCLUDE/previous.asp", "CACHE/blogindex.cache"}
             Assert.True(File.Exists(Path.Combine(blog.Root, name)), name)
         Next
         Assert.Contains("Rebuilt", File.ReadAllText(Path.Combine(blog.Root, "rss.xml")))
+    End Sub
+
+    <Fact>
+    Public Sub TrackbackUserTagAndKeywordGoAndTheListComesBack()
+        Dim user As Integer = CInt(blog.Exec("INSERT INTO blog_Member (mem_Level, mem_Name, mem_Password) VALUES (4, 'leaving', '') ; SELECT last_insert_rowid()"))
+        Dim article As Integer = blog.NewArticle("Linked")
+        blog.Exec("UPDATE blog_Article SET log_AuthorID=@p0 WHERE log_ID=@p1", user, article)
+        Dim tb As Object = blog.Exec("INSERT INTO blog_TrackBack (log_ID, tb_URL) VALUES (@p0, 'http://example.com/t'); SELECT last_insert_rowid()", article)
+        Dim tag As Object = blog.Exec("INSERT INTO blog_Tag (tag_Name, tag_Order, tag_Count) VALUES ('passing', 0, 0); SELECT last_insert_rowid()")
+        blog.Exec("INSERT INTO blog_TagArticle (tag_ID, log_ID) VALUES (@p0, @p1)", tag, article)
+        Dim keyword As Object = blog.Exec("INSERT INTO blog_Keyword (key_Name, key_URL) VALUES ('k', 'http://example.com/k'); SELECT last_insert_rowid()")
+        Dim admin = blog.Admin()
+        Assert.EndsWith("act=TrackbackMng", admin.Location("Cmd.aspx?act=TrackbackDel&id=" & tb.ToString() & "&log_id=" & article))
+        Assert.EndsWith("act=TagMng", admin.Location("Cmd.aspx?act=TagDel&id=" & tag.ToString()))
+        Assert.EndsWith("act=KeywordMng", admin.Location("Cmd.aspx?act=KeywordDel&id=" & keyword.ToString()))
+        Assert.EndsWith("act=UserMng", admin.Location("Cmd.aspx?act=UserDel&id=" & user))
+        Assert.Equal(0L, blog.Exec("SELECT (SELECT COUNT(*) FROM blog_TrackBack WHERE log_ID=@p0) + (SELECT COUNT(*) FROM blog_TagArticle WHERE log_ID=@p0) + (SELECT COUNT(*) FROM blog_Keyword WHERE key_ID=@p2) + (SELECT COUNT(*) FROM blog_Article WHERE log_ID=@p0) + (SELECT COUNT(*) FROM blog_Member WHERE mem_ID=@p1)", article, user, keyword))
+    End Sub
+
+    <Fact>
+    Public Sub RightsAreListedAndLogoutClearsTheLogin()
+        Assert.DoesNotContain(":False", blog.Admin().Text("Cmd.aspx?act=vrs"))
+        Assert.Contains(":False", blog.Client().Text("Cmd.aspx?act=vrs"))
+        Dim answer = blog.Admin().GetAsync("Cmd.aspx?act=logout").Result
+        Assert.Contains("password=;", String.Join(" ", answer.Headers.GetValues("Set-Cookie")))
     End Sub
 End Class

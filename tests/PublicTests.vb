@@ -9,23 +9,9 @@ Public Class PublicTests
         Me.blog = blog
     End Sub
 
-    Private Function NewArticle(ByVal title As String, ByVal content As String, Optional ByVal cate As Integer = 0,
-                                Optional ByVal posted As String = "2026-12-01 10:00:00", Optional ByVal level As Integer = 4) As Integer
-        If cate = 0 Then cate = NewCategory(title)
-        Return CInt(blog.Exec("INSERT INTO blog_Article (log_CateID, log_AuthorID, log_Level, log_Title, log_Intro, log_Content, log_PostTime, log_CommNums, log_ViewNums, log_TrackbackNums, log_Tag, log_IsTop) VALUES (@p0, 1, @p1, @p2, 'intro', @p3, @p4, 0, 0, 0, '', 0); SELECT last_insert_rowid()", cate, level, title, content, posted))
-    End Function
-
-    Private Function NewCategory(ByVal name As String) As Integer
-        Return CInt(blog.Exec("INSERT INTO blog_Category (cate_Name, cate_Order, cate_Count, cate_ParentID) VALUES (@p0, '1', 0, 0); SELECT last_insert_rowid()", name))
-    End Function
-
-    Private Function Location(ByVal client As Net.Http.HttpClient, ByVal path As String) As String
-        Return client.GetAsync(path).Result.Headers.Location.ToString()
-    End Function
-
     <Fact>
     Public Sub HomePageListsTheNewestArticleInNormalAndListMode()
-        Dim id As Integer = NewArticle("Front page news", "x")
+        Dim id As Integer = blog.NewArticle("Front page news", "x")
         ' The pages cached under the current index were built before this article.
         For Each cached As String In Directory.GetFiles(Path.Combine(blog.Root, "CACHE"), "*_default_*")
             File.Delete(cached)
@@ -37,10 +23,10 @@ Public Class PublicTests
 
     <Fact>
     Public Sub ArticlePageShowsContentCommentNeighboursAndTheCommentForm()
-        Dim cate As Integer = NewCategory("read")
-        Dim before As Integer = NewArticle("Before", "b", cate)
-        Dim id As Integer = NewArticle("Read me", "The [b]body[/b]", cate)
-        Dim after As Integer = NewArticle("After", "a", cate)
+        Dim cate As Integer = blog.NewCategory("read")
+        Dim before As Integer = blog.NewArticle("Before", "b", cate)
+        Dim id As Integer = blog.NewArticle("Read me", "The [b]body[/b]", cate)
+        Dim after As Integer = blog.NewArticle("After", "a", cate)
         blog.Exec("INSERT INTO blog_Comment (log_ID, comm_AuthorID, comm_Author, comm_Content, comm_Email, comm_HomePage, comm_PostTime) VALUES (@p0, 0, 'reader', 'Well said', 'r@example.com', '', '2026-12-02 10:00:00')", id)
         Dim client = blog.Client()
         For Each page As String In {"View.aspx?id=" & id, "post/" & id & ".aspx"}
@@ -52,22 +38,23 @@ Public Class PublicTests
             Assert.Contains("action=""/Cmd.aspx?act=cmt""", html)
             Assert.Contains("name=""inpID"" value=""" & id & """", html)
         Next
+        Assert.Contains("Well said", client.Text("View.aspx?act=ViewComments&logid=" & id))
     End Sub
 
     <Fact>
     Public Sub DraftsAndHiddenArticlesAreRefusedToGuests()
         Dim client = blog.Client()
-        Assert.EndsWith("ADMIN/Error.aspx?errorid=9", Location(client, "View.aspx?id=" & NewArticle("Draft", "d", level:=1)))
-        Dim hidden As Integer = NewArticle("Hidden", "h", level:=2)
-        Assert.EndsWith("ADMIN/Error.aspx?errorid=6", Location(client, "post/" & hidden & ".aspx"))
+        Assert.EndsWith("ADMIN/Error.aspx?errorid=9", client.Location("View.aspx?id=" & blog.NewArticle("Draft", "d", level:=1)))
+        Dim hidden As Integer = blog.NewArticle("Hidden", "h", level:=2)
+        Assert.EndsWith("ADMIN/Error.aspx?errorid=6", client.Location("post/" & hidden & ".aspx"))
         Assert.Contains("<h2>Hidden</h2>", blog.Admin().Text("post/" & hidden & ".aspx"))
     End Sub
 
     <Fact>
     Public Sub CatalogListsOnlyTheMatchingArticles()
-        Dim cate As Integer = NewCategory("shelf")
-        NewArticle("On the shelf", "s", cate, "2011-05-03 10:00:00")
-        Dim other As Integer = NewArticle("Elsewhere", "e", NewCategory("other"), "2011-06-03 10:00:00")
+        Dim cate As Integer = blog.NewCategory("shelf")
+        blog.NewArticle("On the shelf", "s", cate, "2011-05-03 10:00:00")
+        Dim other As Integer = blog.NewArticle("Elsewhere", "e", blog.NewCategory("other"), "2011-06-03 10:00:00")
         Dim tag As Integer = CInt(blog.Exec("INSERT INTO blog_Tag (tag_Name, tag_Intro, tag_Order, tag_Count) VALUES ('labelled', '', 0, 1); SELECT last_insert_rowid()"))
         blog.Exec("INSERT INTO blog_TagArticle (tag_ID, tag_Name, log_ID, log_Title) VALUES (@p0, 'labelled', @p1, 'Elsewhere')", tag, other)
         Dim client = blog.Client()
@@ -77,12 +64,12 @@ Public Class PublicTests
             Assert.Contains(pair(1) & "</a></h3>", html)
             Assert.DoesNotContain(pair(2) & "</a></h3>", html)
         Next
-        Assert.EndsWith("ADMIN/Error.aspx?errorid=3", Location(client, "Catalog.aspx?cate=abc"))
+        Assert.EndsWith("ADMIN/Error.aspx?errorid=3", client.Location("Catalog.aspx?cate=abc"))
     End Sub
 
     <Fact>
     Public Sub SearchMarksAWordOfTheContent()
-        NewArticle("Plain title", "a rare quokka appears")
+        blog.NewArticle("Plain title", "a rare quokka appears")
         Dim html As String = blog.Client().Text("Search.aspx?q=quokka")
         Assert.Contains("Plain title</a></h3>", html)
         Assert.Contains("<b style='color:#FF6347'>quokka</b>", html)
@@ -90,15 +77,15 @@ Public Class PublicTests
 
     <Fact>
     Public Sub CategoryFeedListsItsArticle()
-        Dim cate As Integer = NewCategory("fed")
-        NewArticle("Fed article", "f", cate)
+        Dim cate As Integer = blog.NewCategory("fed")
+        blog.NewArticle("Fed article", "f", cate)
         Assert.Contains("<title>Fed article</title>", blog.Client().Text("Rss.aspx?cate=" & cate))
     End Sub
 
     <Fact>
     Public Sub ValidcodeAnswersAGif()
         Dim client = blog.Client()
-        client.Text("View.aspx?id=" & NewArticle("Coded", "c"))
+        client.Text("View.aspx?id=" & blog.NewArticle("Coded", "c"))
         Dim answer = client.GetAsync("Validcode.aspx?name=commentvalid").Result
         Assert.Equal("image/gif", answer.Content.Headers.ContentType.MediaType)
         Assert.Equal("GIF8", System.Text.Encoding.ASCII.GetString(answer.Content.ReadAsByteArrayAsync().Result, 0, 4))
@@ -131,14 +118,14 @@ Public Class PublicTests
         File.WriteAllText(Path.Combine(blog.Root, "upload/fetch-me.txt"), "data")
         Dim id As Integer = CInt(blog.Exec("INSERT INTO blog_Upload (ul_AuthorID, ul_FileSize, ul_FileName, ul_PostTime, ul_Quote, ul_DownNum) VALUES (1, 4, 'fetch-me.txt', '2026-12-01 10:00:00', '', 0); SELECT last_insert_rowid()"))
         Dim client = blog.Client()
-        Assert.EndsWith("/upload/fetch-me.txt", Location(client, "Down.aspx?id=" & id))
+        Assert.EndsWith("/upload/fetch-me.txt", client.Location("Down.aspx?id=" & id))
         Assert.Equal(1L, blog.Exec("SELECT ul_DownNum FROM blog_Upload WHERE ul_ID=@p0", id))
         Assert.Equal("ERROR!", client.Text("Down.aspx?id=999999"))
     End Sub
 
     <Fact>
     Public Sub JSHelperWritesTheMonthCalendarWithItsArticle()
-        Dim id As Integer = NewArticle("Calendar day", "c", posted:="2012-02-10 10:00:00")
+        Dim id As Integer = blog.NewArticle("Calendar day", "c", posted:="2012-02-10 10:00:00")
         Dim script As String = blog.Client().Text("JSHelper.aspx?date=2012-2-1")
         Assert.StartsWith("document.write(""", script)
         Assert.Contains("\/post\/" & id & ".aspx\"">10<", script)
