@@ -50,11 +50,15 @@ Public Class [Global]
     Sub Application_BeginRequest(ByVal sender As Object, ByVal e As EventArgs)
         ' 要求が行われている各時点で実行されます。
         ' An article link <STATIC_DIRECTORY>/<id>.<STATIC_TYPE> (post/5.aspx) is served by View.aspx?id=<id>.
+        ' The settings are read only for a path of that shape, not on every request.
+        Dim m As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(Request.AppRelativeCurrentExecutionFilePath, "^~/(.+)/(\d+)\.([^./]+)$")
+        If Not m.Success Then Return
         Dim cfg As BlogConfiguration = BlogConfiguration.LoadFromFile(Server.MapPath("~/blogconfig.xml"))
         If cfg Is Nothing Then cfg = New BlogConfiguration
-        Dim m As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(Request.AppRelativeCurrentExecutionFilePath, _
-            "^~/" & Text.RegularExpressions.Regex.Escape(cfg.STATIC_DIRECTORY) & "/(\d+)\." & Text.RegularExpressions.Regex.Escape(cfg.STATIC_TYPE) & "$", Text.RegularExpressions.RegexOptions.IgnoreCase)
-        If m.Success Then Context.RewritePath("~/View.aspx", "", "id=" & m.Groups(1).Value)
+        If String.Equals(m.Groups(1).Value, cfg.STATIC_DIRECTORY, StringComparison.OrdinalIgnoreCase) _
+            AndAlso String.Equals(m.Groups(3).Value, cfg.STATIC_TYPE, StringComparison.OrdinalIgnoreCase) Then
+            Context.RewritePath("~/View.aspx", "", "id=" & m.Groups(2).Value)
+        End If
     End Sub
 
     Sub Application_AuthenticateRequest(ByVal sender As Object, ByVal e As EventArgs)
