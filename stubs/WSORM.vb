@@ -258,24 +258,18 @@ Namespace com.galrefen.WSORM
                     While reader.Read()
                         Dim obj As Object = Activator.CreateInstance(map.ObjectType)
                         For Each m As MemberMap In map.MemberMaps
-                            If m.IsColumn AndAlso Not m.Ignored Then SetMember(obj, m.MemberName, reader(m.FieldName))
+                            If m.IsColumn Then
+                                If Not m.Ignored Then SetMember(obj, m.MemberName, reader(m.FieldName))
+                            ElseIf m.CascadedQuery Then
+                                LoadRelated(obj, m, reader(m.FieldName))
+                            End If
                         Next
-                        Dim keys As New Dictionary(Of String, Object)
-                        For Each m As MemberMap In map.MemberMaps
-                            If Not m.IsColumn AndAlso m.CascadedQuery Then keys(m.MemberName) = reader(m.FieldName)
-                        Next
-                        rows.Add(New Object() {obj, keys})
+                        rows.Add(obj)
                     End While
                 End Using
             End Using
             Dim result As Array = Array.CreateInstance(map.ObjectType, rows.Count)
-            For i As Integer = 0 To rows.Count - 1
-                Dim obj As Object = rows(i)(0)
-                For Each pair As KeyValuePair(Of String, Object) In DirectCast(rows(i)(1), Dictionary(Of String, Object))
-                    LoadRelated(obj, map.MemberMaps(pair.Key), pair.Value)
-                Next
-                result.SetValue(obj, i)
-            Next
+            rows.ToArray().CopyTo(result, 0)
             Return result
         End Function
 
