@@ -103,7 +103,7 @@ Public Class AdminTests
     <Fact>
     Public Sub CommentIsEdited()
         Dim article As Integer = blog.NewArticle("Talked about")
-        Dim id As Integer = CInt(blog.Exec("INSERT INTO blog_Comment (log_ID, comm_AuthorID, comm_Author, comm_Content, comm_Email, comm_HomePage, comm_PostTime) VALUES (@p0, 0, 'reader', 'first thought', 'r@example.com', '', '2026-12-02 10:00:00'); SELECT last_insert_rowid()", article))
+        Dim id As Integer = blog.Insert("INSERT INTO blog_Comment (log_ID, comm_AuthorID, comm_Author, comm_Content, comm_Email, comm_HomePage, comm_PostTime) VALUES (@p0, 0, 'reader', 'first thought', 'r@example.com', '', '2026-12-02 10:00:00')", article)
         Dim answer = Submit(blog.Admin(), "ADMIN/EditComment.aspx?id=" & id, "btnPost", "inpArticle", "second thought")
         Assert.EndsWith("ADMIN/Admin.aspx?act=CommentMng", answer.Headers.Location.ToString())
         Assert.Equal("reader|second thought", blog.Exec("SELECT comm_Author || '|' || comm_Content FROM blog_Comment WHERE comm_ID=@p0", id))

@@ -32,6 +32,11 @@ Public Module Paths
             End Using
         End Using
     End Function
+
+    ''' <summary>Runs one INSERT against a database file and returns the new row's key.</summary>
+    Public Function Insert(ByVal dbFile As String, ByVal query As String, ByVal ParamArray args As Object()) As Integer
+        Return CInt(Sql(dbFile, query & "; SELECT last_insert_rowid()", args))
+    End Function
 End Module
 
 ''' <summary>
@@ -52,7 +57,7 @@ Public Class TestDatabase
 
     ''' <summary>Runs one INSERT and returns the new row's key.</summary>
     Public Function Insert(ByVal query As String, ByVal ParamArray args As Object()) As Integer
-        Return CInt(Sql(File, query & "; SELECT last_insert_rowid()", args))
+        Return Paths.Insert(File, query, args)
     End Function
 End Class
 
@@ -108,16 +113,21 @@ Public Class BlogServer
         Return Sql(Path.Combine(Root, "App_Data/blog.db"), query, args)
     End Function
 
+    ''' <summary>Runs one INSERT against the server's database and returns the new row's key.</summary>
+    Public Function Insert(ByVal query As String, ByVal ParamArray args As Object()) As Integer
+        Return Paths.Insert(Path.Combine(Root, "App_Data/blog.db"), query, args)
+    End Function
+
     ''' <summary>Stores a category; returns its id.</summary>
     Public Function NewCategory(ByVal name As String) As Integer
-        Return CInt(Exec("INSERT INTO blog_Category (cate_Name, cate_Order, cate_Count, cate_ParentID) VALUES (@p0, '1', 0, 0); SELECT last_insert_rowid()", name))
+        Return Insert("INSERT INTO blog_Category (cate_Name, cate_Order, cate_Count, cate_ParentID) VALUES (@p0, '1', 0, 0)", name)
     End Function
 
     ''' <summary>Stores an article by the administrator (in a new category of its title unless one is given); returns its id.</summary>
     Public Function NewArticle(ByVal title As String, Optional ByVal content As String = "content", Optional ByVal cate As Integer = 0,
                                Optional ByVal posted As String = "2026-12-01 10:00:00", Optional ByVal level As Integer = 4) As Integer
         If cate = 0 Then cate = NewCategory(title)
-        Return CInt(Exec("INSERT INTO blog_Article (log_CateID, log_AuthorID, log_Level, log_Title, log_Intro, log_Content, log_PostTime, log_CommNums, log_ViewNums, log_TrackbackNums, log_Tag, log_IsTop) VALUES (@p0, 1, @p1, @p2, 'intro', @p3, @p4, 0, 0, 0, '', 0); SELECT last_insert_rowid()", cate, level, title, content, posted))
+        Return Insert("INSERT INTO blog_Article (log_CateID, log_AuthorID, log_Level, log_Title, log_Intro, log_Content, log_PostTime, log_CommNums, log_ViewNums, log_TrackbackNums, log_Tag, log_IsTop) VALUES (@p0, 1, @p1, @p2, 'intro', @p3, @p4, 0, 0, 0, '', 0)", cate, level, title, content, posted)
     End Function
 
     ''' <summary>A client with its own cookies; logged in as the given user when a name is given.</summary>

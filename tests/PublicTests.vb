@@ -55,7 +55,7 @@ Public Class PublicTests
         Dim cate As Integer = blog.NewCategory("shelf")
         blog.NewArticle("On the shelf", "s", cate, "2011-05-03 10:00:00")
         Dim other As Integer = blog.NewArticle("Elsewhere", "e", blog.NewCategory("other"), "2011-06-03 10:00:00")
-        Dim tag As Integer = CInt(blog.Exec("INSERT INTO blog_Tag (tag_Name, tag_Intro, tag_Order, tag_Count) VALUES ('labelled', '', 0, 1); SELECT last_insert_rowid()"))
+        Dim tag As Integer = blog.Insert("INSERT INTO blog_Tag (tag_Name, tag_Intro, tag_Order, tag_Count) VALUES ('labelled', '', 0, 1)")
         blog.Exec("INSERT INTO blog_TagArticle (tag_ID, tag_Name, log_ID, log_Title) VALUES (@p0, 'labelled', @p1, 'Elsewhere')", tag, other)
         Dim client = blog.Client()
         For Each pair As String() In {({"Catalog.aspx?cate=" & cate, "On the shelf", "Elsewhere"}), ({"Catalog.aspx?date=2011-5", "On the shelf", "Elsewhere"}),
@@ -116,7 +116,7 @@ Public Class PublicTests
     <Fact>
     Public Sub DownRedirectsToTheFileAndCountsOrAnswersError()
         File.WriteAllText(Path.Combine(blog.Root, "upload/fetch-me.txt"), "data")
-        Dim id As Integer = CInt(blog.Exec("INSERT INTO blog_Upload (ul_AuthorID, ul_FileSize, ul_FileName, ul_PostTime, ul_Quote, ul_DownNum) VALUES (1, 4, 'fetch-me.txt', '2026-12-01 10:00:00', '', 0); SELECT last_insert_rowid()"))
+        Dim id As Integer = blog.Insert("INSERT INTO blog_Upload (ul_AuthorID, ul_FileSize, ul_FileName, ul_PostTime, ul_Quote, ul_DownNum) VALUES (1, 4, 'fetch-me.txt', '2026-12-01 10:00:00', '', 0)")
         Dim client = blog.Client()
         Assert.EndsWith("/upload/fetch-me.txt", client.Location("Down.aspx?id=" & id))
         Assert.Equal(1L, blog.Exec("SELECT ul_DownNum FROM blog_Upload WHERE ul_ID=@p0", id))
