@@ -1,6 +1,7 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="com.galrefen.WSBLog.EditUser" %>
 <html>
 <head><meta http-equiv="Content-Type" content="text/html; charset=utf-8" /><title><%= PageTitle %></title>
+<script type="text/javascript" src="../SCRIPT/md5.js"></script>
 <script type="text/javascript" src="../SCRIPT/common.js"></script>
 </head>
 <body>
