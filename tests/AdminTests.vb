@@ -126,7 +126,7 @@ Public Class AdminTests
         For Each m As Match In Regex.Matches(admin.Text("ADMIN/EditUser.aspx"), "<script [^>]*src=""([^""]*)""")
             scripts &= admin.Text("ADMIN/" & m.Groups(1).Value)
         Next
-        Assert.True(scripts.IndexOf("function md5(") >= 0 AndAlso scripts.IndexOf("function md5(") < scripts.IndexOf("function MD5("))
+        Assert.InRange(scripts.IndexOf("function md5("), 0, scripts.IndexOf("function MD5("))
         Submit(admin, "ADMIN/EditUser.aspx", "btnPost", "edtName", "writer", "cmbUserLevel", "3", "edtPassword", Md5Hex("secret1"), "edtEmail", "w@example.com")
         Assert.Equal(3L, blog.Exec("SELECT mem_Level FROM blog_Member WHERE mem_Name='writer'"))
         Submit(admin, "ADMIN/EditUser.aspx", "btnPost", "edtName", "peer", "cmbUserLevel", "1", "edtPassword", Md5Hex("secret1"), "edtEmail", "p@example.com")
