@@ -155,6 +155,8 @@ Public Class AdminTests
 
     <Fact>
     Public Sub UploadedFileIsRecordedAndDownloaded()
+        ' the callback writes the code into document.edit.txaContent, which needs the form's name
+        Assert.Contains("<form name=""edit""", blog.Admin().Text("ADMIN/EditArticle.aspx"))
         Dim answer As String = Upload("note.txt", "hello file").Content.ReadAsStringAsync().Result
         Dim id As String = Regex.Match(answer, "parent\.uploadCallback\(\{ID:\d+,FileName:""[^""]*"",UBB:""\[UPLOAD=(\d+)\]""\}\)").Groups(1).Value
         Assert.Matches("^\d{17}\.txt$", CStr(blog.Exec("SELECT ul_FileName FROM blog_Upload WHERE ul_ID=@p0 AND ul_AuthorID=1", id)))

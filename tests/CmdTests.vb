@@ -118,7 +118,9 @@ Public Class CmdTests
 
     <Fact>
     Public Sub RightsAreListedAndLogoutClearsTheLogin()
-        Assert.DoesNotContain(":False", blog.Admin().Text("Cmd.aspx?act=vrs"))
+        Dim rights = blog.Admin().GetAsync("Cmd.aspx?act=vrs").Result
+        Assert.Equal("utf-8", rights.Content.Headers.ContentType.CharSet)
+        Assert.DoesNotContain(":False", rights.Content.ReadAsStringAsync().Result)
         Assert.Contains(":False", blog.Client().Text("Cmd.aspx?act=vrs"))
         Dim answer = blog.Admin().GetAsync("Cmd.aspx?act=logout").Result
         Assert.Contains("password=;", String.Join(" ", answer.Headers.GetValues("Set-Cookie")))

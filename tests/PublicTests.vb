@@ -107,6 +107,10 @@ Public Class PublicTests
             "edtCheckOut", checkCode, "btnPost", "login").Headers.Location.ToString()
         Assert.EndsWith("Cmd.aspx?act=admin", submit(code))
         Assert.Contains("ADMIN/Error.aspx?errorid=8", submit("x"))
+        ' the database holds every password hash that the login cookie carries; neither it nor bin/ is served
+        For Each hidden As String In {"App_Data/blog.db", "bin/comgalrefenWSBLog.dll"}
+            Assert.Equal(Net.HttpStatusCode.NotFound, client.GetAsync(hidden).Result.StatusCode)
+        Next
     End Sub
 
     Private Shared Function Hidden(ByVal page As String, ByVal name As String) As String
