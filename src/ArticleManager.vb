@@ -198,7 +198,7 @@ Public Class ArticleManager
         strCriteria = "([Level]>1) ORDER BY [PostTime] DESC"
         articles = s.Query(GetType(TArticle), strCriteria, 1)
         If (articles Is Nothing OrElse articles.Length <= 0) Then
-            Return Nothing
+            Return New String() {}
         End If
         ' Despite its name, dtmFirstArticle holds the first day of the newest article's month, and
         ' dtmLatestArticle below holds the oldest one's.
@@ -209,7 +209,7 @@ Public Class ArticleManager
         strCriteria = "([Level]>1) ORDER BY [PostTime] ASC"
         articles = s.Query(GetType(TArticle), strCriteria, 1)
         If (articles Is Nothing OrElse articles.Length <= 0) Then
-            Return Nothing
+            Return New String() {}
         End If
         dtmLatestArticle = articles(0).PostTime
         dtmLatestArticle = New DateTime(dtmLatestArticle.Year, dtmLatestArticle.Month, 1)

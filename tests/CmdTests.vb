@@ -126,3 +126,23 @@ Public Class CmdTests
         Assert.Contains("password=;", String.Join(" ", answer.Headers.GetValues("Set-Cookie")))
     End Sub
 End Class
+
+''' <summary>The rebuild on a blog of its own, where no article is published yet.</summary>
+Public Class UnpublishedBlogTests
+    Implements IClassFixture(Of BlogServer)
+    Private ReadOnly blog As BlogServer
+
+    Public Sub New(ByVal blog As BlogServer)
+        Me.blog = blog
+    End Sub
+
+    <Fact>
+    Public Sub RebuildWritesFragmentsAndFeedsWhileOnlyADraftExists()
+        blog.NewArticle("Only a draft", level:=1)
+        Assert.Equal(New BlogMessages().MSG_REBUILD_SUCCESS, blog.Admin().Text("Cmd.aspx?act=BlogReBuild"))
+        For Each name As String In {"rss.xml", "atom.xml", "sitemap.xml", "INCLUDE/archives.asp", "INCLUDE/catalog.asp"}
+            Assert.True(File.Exists(Path.Combine(blog.Root, name)), name)
+        Next
+        Assert.Equal(Net.HttpStatusCode.OK, blog.Client().GetAsync("Rss.aspx").Result.StatusCode)
+    End Sub
+End Class
