@@ -73,6 +73,8 @@ Public Class Cmd
                 done = MutiComment(errMessage)
             Case "MutiArticle"
                 done = MutiArticle(errMessage)
+            Case "AutoSave"
+                Response.Write(AutoSave())
             Case "BlogReBuild"
                 Call New BlogBuilder(BlogContext).MakeBlogReBuild()
                 Response.Write(Messages.MSG_REBUILD_SUCCESS)
@@ -88,6 +90,28 @@ Public Class Cmd
         End If
         Response.End()
     End Sub
+
+    ''' <summary>
+    ''' The editor's autosave panel: a POST keeps its body, the editor's text, as the current user's
+    ''' draft in App_Data/; a GET answers that draft, or 404 while there is none.
+    ''' </summary>
+    Private Function AutoSave() As String
+        If Not CheckRights("ArticleEdt") Then Return Messages.MSG_NOT_PRIVILEGE_AUTO_SAVE
+        Dim draft As String = IO.Path.Combine(BlogPath, "App_Data/draft_" & CurrentUser.ID & ".txt")
+        If Request.HttpMethod <> "POST" Then
+            Response.ContentType = "text/plain"
+            If IO.File.Exists(draft) Then Return LoadFromFile(draft, "utf-8")
+            Response.StatusCode = 404
+            Return ""
+        End If
+        Try
+            Request.InputStream.Position = 0
+            SaveToFile(draft, New IO.StreamReader(Request.InputStream, Text.Encoding.UTF8).ReadToEnd(), "utf-8")
+            Return Messages.MSG_AUTO_SAVE_SUCCESS
+        Catch ex As Exception
+            Return Messages.MSG_AUTO_SAVE_FAILED
+        End Try
+    End Function
 
     ''' <summary>
     ''' Deletes each comment chosen in the comment list ("id;logid" values) when edtdelete is 1.

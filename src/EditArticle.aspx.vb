@@ -240,6 +240,8 @@ Public Class EditArticle
         AutoSavePanel1.HintSaving = Messages.MSG_SAVING
         AutoSavePanel1.HintSave = Messages.MSG_SAVE
         AutoSavePanel1.HintView = Messages.MSG_VIEW
+        AutoSavePanel1.SaveServiceUrl = BlogRootUrl & "Cmd.aspx?act=AutoSave"
+        AutoSavePanel1.SavedDraftFileUrl = BlogRootUrl & "Cmd.aspx?act=AutoSave"
     End Sub
 #End Region
 

@@ -52,6 +52,8 @@ Public Class RightsHelper
 				Return 3		'数据项删除
 			Case "ArticleBud"
 				Return 3
+			Case "AutoSave"
+				Return 5		' the editor's draft; the act itself answers MSG_NOT_PRIVILEGE_AUTO_SAVE without ArticleEdt
 
 			Case "CategoryMng"
 				Return 1		'分类目录管理

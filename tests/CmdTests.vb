@@ -117,6 +117,19 @@ Public Class CmdTests
     End Sub
 
     <Fact>
+    Public Sub AutoSaveKeepsTheDraftAsTypedAndRefusesAVisitor()
+        Dim typed As String = "Tom & Jerry: a=b+c, 100% 中文"
+        Dim save = Function(client As Net.Http.HttpClient, body As String) client.PostAsync("Cmd.aspx?act=AutoSave",
+            New Net.Http.StringContent(body, System.Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result.Content.ReadAsStringAsync().Result
+        Dim admin = blog.Admin()
+        Assert.Contains("url = ""/Cmd.aspx?act=AutoSave""", admin.Text("ADMIN/EditArticle.aspx"))
+        Assert.Equal(New BlogMessages().MSG_AUTO_SAVE_SUCCESS, save(admin, typed))
+        Assert.Equal(New BlogMessages().MSG_NOT_PRIVILEGE_AUTO_SAVE, save(blog.Client(), "not kept"))
+        Assert.Equal(typed, admin.Text("Cmd.aspx?act=AutoSave&random=0.5"))
+        Assert.Single(Directory.GetFiles(Path.Combine(blog.Root, "App_Data"), "draft_*"))
+    End Sub
+
+    <Fact>
     Public Sub RightsAreListedAndLogoutClearsTheLogin()
         Dim rights = blog.Admin().GetAsync("Cmd.aspx?act=vrs").Result
         Assert.Equal("utf-8", rights.Content.Headers.ContentType.CharSet)
