@@ -241,9 +241,9 @@ Public Class ArticleManager
             strCriteria = "([Level]>1) AND [PostTime] BETWEEN '" + strMonth + "-1' AND '" + CStr(i) + "-" + CStr(j) + "-1'"
             intElements = s.QueryCount(GetType(TArticle), strCriteria)
             If (intElements > 0) Then
-                ' A positive maxcount stops the loop when k reaches it; zero or less returns every
-                ' month that has articles.
-                If (maxcount > 0 AndAlso k = maxcount) Then
+                ' A positive maxcount stops the loop once k passes it, so at most maxcount months
+                ' come back; zero or less returns every month that has articles.
+                If (maxcount > 0 AndAlso k > maxcount) Then
                     Exit For
                 End If
                 ' Each result is "year-month", a tab, then the article count.

@@ -79,10 +79,21 @@ Public Class EditComment
 
     Private Sub btnPost_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPost.ServerClick
         Dim c As New TComment
+        Dim objLog As New TArticle
+        Dim objCommentMng As New CommentManager
+        Dim objLogMng As New ArticleManager
 
-        c.ID = CInt(inpCommentID.Value)
-        c.LogID = CInt(inpLogID.Value)
-        c.AuthorID = Me.CurrentUser.ID
+        ' The stored comment keeps its article and its author; only those whom InitForm lets
+        ' edit it may save it.
+        If Not objCommentMng.LoadInfoByID(CInt(inpCommentID.Value), c) Then
+            ShowError(38)
+        End If
+        If Not objLogMng.LoadInfoByID(c.LogID, objLog) Then
+            ShowError(9)
+        End If
+        If Not (c.AuthorID = Me.CurrentUser.ID Or objLog.AuthorID = Me.CurrentUser.ID Or CheckRights("Root")) Then
+            ShowError(6)
+        End If
         c.Author = inpName.Value
         c.Content = Request(inpArticle.ClientID)
         c.Email = inpEmail.Value

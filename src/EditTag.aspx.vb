@@ -97,7 +97,7 @@ Public Class EditTag
         tagInfo = New TTag
         tagInfo.ID = CInt(edtID.Value)
         tagInfo.Name = edtName.Value
-        tagInfo.Order = CInt(edtOrder.Value)
+        If IsNumeric(edtOrder.Value) Then tagInfo.Order = CInt(edtOrder.Value)
         tagInfo.Intro = edtIntro.Value
         If tm.Post(tagInfo, False) Then
             edtID.Value = tagInfo.ID.ToString

@@ -192,6 +192,7 @@ Class KeywordManager
         Dim s As ISession = SessionFactory.CreateSession
         s.ObjectMaps(GetType(TKeyword)).IsView = True
         Dim keywords() As TKeyword = s.Query(GetType(TKeyword), whereString, 1)
+        If keywords Is Nothing OrElse keywords.Length <= 0 Then Return False
         keyword.CopyFrom(keywords(0))
         Return True
     End Function
@@ -383,6 +384,7 @@ Class CommentManager
         Dim whereString As String = "[ID]=" + commentId.ToString
         Dim s As ISession = SessionFactory.CreateSession
         Dim comments() As TComment = s.Query(GetType(TComment), whereString, 1)
+        If comments Is Nothing OrElse comments.Length <= 0 Then Return False
         comment.CopyFrom(comments(0))
         Return True
     End Function

@@ -10,6 +10,9 @@ Public Class ObjectMemberHelper
     Public Shared Function GetMemberValue(ByVal strMemberName As String, ByVal obj As Object) As Object
         Dim t As Type = obj.GetType()
         Dim members() As MemberInfo = t.GetMember(strMemberName)
+        If members Is Nothing Or members.Length = 0 Then
+            Return Nothing
+        End If
 
         Dim member As MemberInfo = members(0)
 

@@ -161,13 +161,13 @@ Public Class PageBlogConfigManager
 		Call SaveValueForSetting("Numeric", "ZC_PAGEBAR_COUNT_WAP", intZC_PAGEBAR_COUNT_WAP)
 
 		Dim strZC_SINGLE_SIZE_WAP As String = Request.Form("edtZC_SINGLE_SIZE_WAP")
-		Call SaveValueForSetting("Numeric", "", strZC_SINGLE_SIZE_WAP)
+		Call SaveValueForSetting("Numeric", "ZC_SINGLE_SIZE_WAP", strZC_SINGLE_SIZE_WAP)
 
 		Dim strZC_SINGLE_PAGEBAR_COUNT_WAP As String = Request.Form("edtZC_SINGLE_PAGEBAR_COUNT_WAP")
 		Call SaveValueForSetting("Numeric", "ZC_SINGLE_PAGEBAR_COUNT_WAP", strZC_SINGLE_PAGEBAR_COUNT_WAP)
 
 		Dim strZC_COMMENT_PAGEBAR_COUNT_WAP As String = Request.Form("edtZC_COMMENT_PAGEBAR_COUNT_WAP")
-		Call SaveValueForSetting("Numeric", "", strZC_COMMENT_PAGEBAR_COUNT_WAP)
+		Call SaveValueForSetting("Numeric", "ZC_COMMENT_PAGEBAR_COUNT_WAP", strZC_COMMENT_PAGEBAR_COUNT_WAP)
 
 
 		Dim strWapFileName As String = Request.Form("edtWapFileName")

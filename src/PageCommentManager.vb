@@ -157,6 +157,9 @@ Friend Class PageCommentManager
 			CurrentUser.Password = Pass
 			CurrentUser.Name = c.Author
 			If Not pm.Verify(CurrentUser) Then
+				' As on the login page, a failed login spends the verification code.
+				Dim pageCodeTemp As PageVerificationCode = New PageVerificationCode(Me.BlogContext)
+				pageCodeTemp.CreateVerificationSession("commentvalid")
 				Response.Clear()
 				Response.Write("LoginFailed")
 				Response.End()

@@ -212,12 +212,23 @@ Friend Class PageTrackbackManager
             hps.Method = "POST"
             hps.ContentType = "application/x-www-form-urlencoded"
             hps.ContentLength = byData.Length
-            strm = hps.GetRequestStream()
-            strm.Write(byData, 0, byData.Length)
-            strm.Close()
-            hps.GetResponse().Close()
+            ' The far end answers <error>0</error> when it took the trackback; a refusal, an
+            ' error status or a lost connection is a failed send.
+            Try
+                strm = hps.GetRequestStream()
+                Try
+                    strm.Write(byData, 0, byData.Length)
+                Finally
+                    strm.Close()
+                End Try
+                Using answer As WebResponse = hps.GetResponse(), reader As New StreamReader(answer.GetResponseStream())
+                    Return InStr(reader.ReadToEnd(), "<error>0</error>") > 0
+                End Using
+            Catch ex As WebException
+                Return False
+            End Try
         End If
 
-        Return True
+        Return False
     End Function
 End Class

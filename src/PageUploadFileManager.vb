@@ -67,8 +67,8 @@ Friend Class PageUploadFileManager
             For Each fl In fileList
                 Response.Write("<tr>")
                 Response.Write("<td>" & fl.ID & "</td>")
-                Response.Write("<td>" & Users(fl.AuthorID).Name & "</td>")
-                Response.Write("<td><a href='" & Page.BlogRootUrl & "upload/" & fl.FileName & "' target='_blank'>" & fl.FileName & "</a></td>")
+                Response.Write("<td>" & Server.HtmlEncode(Users(fl.AuthorID).Name) & "</td>")
+                Response.Write("<td><a href='" & Page.BlogRootUrl & "upload/" & Server.HtmlEncode(fl.FileName) & "' target='_blank'>" & Server.HtmlEncode(fl.FileName) & "</a></td>")
                 Response.Write("<td>" & fl.FileSize & "KB</td>")
                 Response.Write("<td>" & fl.PostTime.ToString("yyyy-MM-dd") & "</td>")
                 Response.Write("<td>")

@@ -12,7 +12,7 @@ Public Class PageUserManager
 	End Sub
 
 	Public Function Login(ByRef errMessage As String) As Boolean
-		If Request.Form("edtCheckOut") <> Session("loginvalid").ToString Then
+		If Session("loginvalid") Is Nothing OrElse Request.Form("edtCheckOut") <> Session("loginvalid").ToString Then
                errMessage = "Verification Code Error!"
 			Return False
 		End If

@@ -84,7 +84,7 @@ Public Class RegexUbbHtmlHandler
             strContent = objRegExp.Replace(strContent, "<s>$2</s>")
 
             objRegExp.Pattern = "(\[QUOTE\])([\u0000-\uffff]+?)(\[\/QUOTE\])"
-            strContent = objRegExp.Replace(strContent, "<div class=""quote""'>$2" & Chr(13) & Chr(10) & "</div>")
+            strContent = objRegExp.Replace(strContent, "<div class=""quote"">$2" & Chr(13) & Chr(10) & "</div>")
             objRegExp.Pattern = "(\[QUOTE=)(.+?)(\])([\u0000-\uffff]+?)(\[\/QUOTE\])"
             strContent = objRegExp.Replace(strContent, "<div class=""quote quote2""><div class=""quote-title"">" & HintMessageQuoteFrom & " $2</div>$4" & Chr(13) & Chr(10) & "</div>")
 
@@ -144,9 +144,9 @@ Public Class RegexUbbHtmlHandler
             strContent = objRegExp.Replace(strContent, "<img class=""float-left"" style=""float:left"" src=""$4"" alt="""" title="""" width=""$2"" onload=""resizeimg(this);"" onmouseover=""overimg(this);"" onmouseout=""outimg(this);"" " & " onclick=""openimg(this);""" & "/>")
             objRegExp.Pattern = "(\[IMG_LEFT\])(.+?)(\[\/IMG_LEFT\])"
             strContent = objRegExp.Replace(strContent, "<img class=""float-left"" style=""float:left"" src=""$2"" alt="""" title="""" onload=""resizeimg(this);"" onmouseover=""overimg(this);"" onmouseout=""outimg(this);"" " & " onclick=""openimg(this);""" & "/>")
-            objRegExp.Pattern = "(\[IMG_RIGHT=)([0-9]*),([0-9]*),(.*)(\])(.+?)(\[\/IMG_RIGHT\])"
+            objRegExp.Pattern = "(\[IMG_RIGHT=)([0-9]*),([0-9]*),([^\n\[]*)(\])(.+?)(\[\/IMG_RIGHT\])"
             strContent = objRegExp.Replace(strContent, "<img class=""float-right"" style=""float:right"" src=""$6"" alt=""$4"" title=""$4"" width=""$2"" height=""$3"" onload=""resizeimg(this);"" onmouseover=""overimg(this);"" onmouseout=""outimg(this);"" " & " onclick=""openimg(this);""" & "/>")
-            objRegExp.Pattern = "(\[IMG_RIGHT=)([0-9]*),(.*)(\])(.+?)(\[\/IMG_RIGHT\])"
+            objRegExp.Pattern = "(\[IMG_RIGHT=)([0-9]*),([^\n\[]*)(\])(.+?)(\[\/IMG_RIGHT\])"
             strContent = objRegExp.Replace(strContent, "<img class=""float-right"" style=""float:right"" src=""$5"" alt=""$3"" title=""$3"" width=""$2"" onload=""resizeimg(this);"" onmouseover=""overimg(this);"" onmouseout=""outimg(this);"" " & " onclick=""openimg(this);""" & "/>")
             objRegExp.Pattern = "(\[IMG_RIGHT=)([0-9]*)(\])(.+?)(\[\/IMG_RIGHT\])"
             strContent = objRegExp.Replace(strContent, "<img class=""float-right"" style=""float:right"" src=""$4"" alt="""" title="""" width=""$2"" onload=""resizeimg(this);"" onmouseover=""overimg(this);"" onmouseout=""outimg(this);"" " & " onclick=""openimg(this);""" & "/>")
@@ -200,7 +200,7 @@ Public Class RegexUbbHtmlHandler
         If UbbAutoKeywordEnable And (InStr(para, "[key]") > 0 Or InStr(para, "[keyword]") > 0) Then
             If Not UbbKeywords Is Nothing Then
                 For Each objUbbKey As UbbKeyword In UbbKeywords
-                    objRegExp.Pattern = "((<.*)(" & objUbbKey.Word & ")(.*>))|((<a.*)(" & objUbbKey.Word & ")(\/a>))"
+                    objRegExp.Pattern = "((<.*)(" & Regex.Escape(objUbbKey.Word) & ")(.*>))|((<a.*)(" & Regex.Escape(objUbbKey.Word) & ")(\/a>))"
                     Dim objMatches As MatchCollection = objRegExp.Execute(strContent)
                     For Each objMatch As Match In objMatches
                         strContent = Replace(strContent, objMatch.Value, Chr(11) & Chr(9) & Chr(11))

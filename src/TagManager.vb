@@ -58,7 +58,7 @@ Friend Class TagManager
 
         Dim session As ISession = SessionFactory.CreateSession()
 
-        tags = session.Query(GetType(TTag), strCondition, startIndex, pageSize2)
+        tags = session.Query(GetType(TTag), strSort, startIndex, pageSize2)
         recordCount = session.QueryCount(GetType(TTag), strCondition)
         ' pagesize must be above zero.
         pagecount = CInt(Math.Ceiling(recordCount / pagesize))

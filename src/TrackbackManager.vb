@@ -103,6 +103,11 @@ Friend Class TrackbackManager
             errmsg = "url is long"
             Return False
         End If
+        ' The url becomes a link, so only a web address or a path of this site is taken.
+        If Not (tb.Url.StartsWith("http://", StringComparison.OrdinalIgnoreCase) Or tb.Url.StartsWith("https://", StringComparison.OrdinalIgnoreCase) Or tb.Url.StartsWith("/")) Then
+            errmsg = "invalid parameter"
+            Return False
+        End If
         If Len(tb.Blog) > emailMax Then
             errmsg = "name is long"
             Return False

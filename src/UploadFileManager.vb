@@ -20,6 +20,7 @@ Friend Class UploadFileManager : Inherits BusinessRulesBase
         Dim session As ISession
         Dim clause As String = ""
         Dim i As Integer
+        If articleIds.Length = 0 Then Return New Integer() {}
         For Each i In articleIds
             If clause = "" Then clause = "[Quote] LIKE '%[" & i.ToString & "]%' " Else clause = clause & " OR [Quote] LIKE '%[" & i.ToString & "]%' "
         Next

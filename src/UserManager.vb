@@ -114,7 +114,7 @@ Public Class UserManager : Inherits BusinessRulesBase
     ''' <summary>
     ''' A lower Level number means more power, and Level must be 1 to 5. A new user (ID 0) needs a
     ''' Level number above the current user's. Users may edit themselves only without changing their
-    ''' Level, and may edit others only when the other Level number is higher.
+    ''' Level, and may edit others only when the other Level number, stored and new, is higher.
     ''' </summary>
     Public Function Edit(ByVal editedUser As TUser, ByVal currentUser As TUser) As Boolean
         If editedUser.Level < 1 Or editedUser.Level > 5 Then
@@ -137,6 +137,10 @@ Public Class UserManager : Inherits BusinessRulesBase
             End If
             Dim oldUser As New TUser
             If LoadInfoByID(editedUser.ID, oldUser) Then
+                ' Others may be edited only while their stored Level number is higher, too.
+                If editedUser.ID <> currentUser.ID And oldUser.Level <= currentUser.Level Then
+                    Throw New NotEnoughPowerException("Not Enough Power to edit User info.")
+                End If
                 ' A blank or missing password keeps the stored one, so an edit form can leave the
                 ' field empty.
                 If (editedUser.Password Is Nothing) OrElse Len(editedUser.Password) = 0 Then

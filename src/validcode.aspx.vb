@@ -24,6 +24,10 @@ Public Class Validcode
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim sVerificationString As String
+        ' Without a name, or once the session has no code under it, there is nothing to draw.
+        If Request.QueryString("name") Is Nothing OrElse Session(Request.QueryString("name")) Is Nothing Then
+            Exit Sub
+        End If
         sVerificationString = Session(Request.QueryString("name")).ToString()
 
         ' With both name and id, only one character is drawn. The id is a 1-based position in the

@@ -86,6 +86,9 @@ Public Class AdminTests
         Dim answer = Submit(blog.Admin(), "ADMIN/EditArticle.aspx?id=" & id, "btnSend", "edtTrackback", blog.Url & "Cmd.aspx?act=tb&id=" & id)
         Assert.Contains("Trackback OK!", answer.Content.ReadAsStringAsync().Result)
         Assert.Equal("Pinging", blog.Exec("SELECT tb_Title FROM blog_TrackBack WHERE log_ID=@p0", id))
+        ' the far end has no such article and answers error 1
+        answer = Submit(blog.Admin(), "ADMIN/EditArticle.aspx?id=" & id, "btnSend", "edtTrackback", blog.Url & "Cmd.aspx?act=tb&id=" & (id + 1000))
+        Assert.Contains(New BlogMessages().ERROR_MESSAGES(20), answer.Content.ReadAsStringAsync().Result)
     End Sub
 
     <Fact>
@@ -106,7 +109,7 @@ Public Class AdminTests
         Dim id As Integer = blog.Insert("INSERT INTO blog_Comment (log_ID, comm_AuthorID, comm_Author, comm_Content, comm_Email, comm_HomePage, comm_PostTime) VALUES (@p0, 0, 'reader', 'first thought', 'r@example.com', '', '2026-12-02 10:00:00')", article)
         Dim answer = Submit(blog.Admin(), "ADMIN/EditComment.aspx?id=" & id, "btnPost", "inpArticle", "second thought")
         Assert.EndsWith("ADMIN/Admin.aspx?act=CommentMng", answer.Headers.Location.ToString())
-        Assert.Equal("reader|second thought", blog.Exec("SELECT comm_Author || '|' || comm_Content FROM blog_Comment WHERE comm_ID=@p0", id))
+        Assert.Equal("reader|second thought|0", blog.Exec("SELECT comm_Author || '|' || comm_Content || '|' || comm_AuthorID FROM blog_Comment WHERE comm_ID=@p0", id))
     End Sub
 
     <Fact>
@@ -114,6 +117,8 @@ Public Class AdminTests
         Dim admin = blog.Admin()
         Submit(admin, "ADMIN/EditTag.aspx", "btnPost", "edtName", "fastened", "edtOrder", "2", "edtIntro", "about labels")
         Assert.Equal("about labels|2", blog.Exec("SELECT tag_Intro || '|' || tag_Order FROM blog_Tag WHERE tag_Name='fastened'"))
+        Submit(admin, "ADMIN/EditTag.aspx", "btnPost", "edtName", "unordered", "edtOrder", "")
+        Assert.Equal(1L, blog.Exec("SELECT COUNT(*) FROM blog_Tag WHERE tag_Name='unordered'"))
         Submit(admin, "ADMIN/EditKeyword.aspx", "btnPost", "edtName", "linked", "edtUrl", "http://example.com/linked", "edtIntro", "a link")
         Assert.Equal("http://example.com/linked", blog.Exec("SELECT key_URL FROM blog_Keyword WHERE key_Name='linked'"))
     End Sub
@@ -163,6 +168,8 @@ Public Class AdminTests
         Dim down = blog.Client().Location("Down.aspx?id=" & id)
         Assert.Equal("hello file", blog.Client().Text(down))
         Assert.Equal(1L, blog.Exec("SELECT ul_DownNum FROM blog_Upload WHERE ul_ID=@p0", id))
+        blog.Exec("INSERT INTO blog_Upload (ul_AuthorID, ul_FileSize, ul_FileName, ul_PostTime, ul_Quote, ul_DownNum) VALUES (1, 1, 'Tom_&_Jerry.txt', '2026-12-01 10:00:00', '', 0)")
+        Assert.Contains(">Tom_&amp;_Jerry.txt</a>", blog.Admin().Text("ADMIN/Admin.aspx?act=FileMng"))
     End Sub
 
     <Fact>

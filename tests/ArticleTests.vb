@@ -25,6 +25,7 @@ Public Class ArticleTests
         Dim leap As TArticle = Post("leap", #2024-02-29 12:00:00#)
         Dim months As String() = Array.FindAll(am.GetMonthArchivesStat(-1), Function(m) Not m.StartsWith("2020"))
         Assert.Equal({"2023-11" & vbTab & "3", "2023-12" & vbTab & "1", "2024-2" & vbTab & "1"}, months)
+        Assert.Single(am.GetMonthArchivesStat(1))
         Dim ids = Function(arts As TArticle()) Array.ConvertAll(arts, Function(a) a.ID)
         Assert.Equal({late.ID}, ids(am.QueryDayArticles(2023, 11, 30, 10, True, True, True)))
         Assert.Equal({dec.ID}, ids(am.QueryDayArticles(2023, 12, 1, 10, True, True, True)))

@@ -9,9 +9,9 @@ Public Class CmdTests
         Me.blog = blog
     End Sub
 
-    Private Function Comment(ByVal client As Net.Http.HttpClient, ByVal id As Integer, ByVal text As String, Optional ByVal verify As String = "") As String
+    Private Function Comment(ByVal client As Net.Http.HttpClient, ByVal id As Integer, ByVal text As String, Optional ByVal verify As String = "", Optional ByVal pass As String = "") As String
         Return client.Post("Cmd.aspx?act=cmt", "ID", "0", "inpID", id.ToString(), "inpName", "visitor", "inpArticle", text,
-                           "inpEmail", "v@example.com", "inpHomepage", "", "inpVerify", verify, "chkLogin", "0", "chkReg", "0", "inpPass", "").Content.ReadAsStringAsync().Result
+                           "inpEmail", "v@example.com", "inpHomepage", "", "inpVerify", verify, "chkLogin", If(pass = "", "0", "1"), "chkReg", "0", "inpPass", pass).Content.ReadAsStringAsync().Result
     End Function
 
     Private Sub SetVerify(ByVal enabled As Boolean)
@@ -35,6 +35,10 @@ Public Class CmdTests
         End Try
         client.Text("View.aspx?id=" & id)
         Assert.Equal("inpVerify", Comment(client, id, "Wrong code", "0000"))
+        ' a failed login spends the code that was shown
+        Dim code As String = client.ShownCode("commentvalid")
+        Assert.Equal("LoginFailed", Comment(client, id, "Logged in", code, Md5Hex("not mine")))
+        Assert.Equal("inpVerify", Comment(client, id, "Logged in", code, Md5Hex("not mine")))
     End Sub
 
     <Fact>
@@ -85,6 +89,7 @@ Public Class CmdTests
         Dim admin = blog.Admin()
         admin.Post("Cmd.aspx?act=MutiComment", "selAnnounce", ids(0) & ";" & a, "selAnnounce", ids(1) & ";" & a, "edtdelete", "1")
         Assert.Equal(0L, blog.Exec("SELECT COUNT(*) FROM blog_Comment WHERE log_ID=@p0", a))
+        Assert.Contains("ADMIN/Error.aspx", admin.Location("Cmd.aspx?act=CommentDel&id=" & ids(0)))
         admin.Post("Cmd.aspx?act=MutiArticle", "selAnnounce", a.ToString(), "selAnnounce", b.ToString(), "edtcate", target.ToString(), "edtlevel", "-1", "edttop", "2")
         Assert.Equal(2L, blog.Exec("SELECT COUNT(*) FROM blog_Article WHERE log_CateID=@p0 AND log_Level=4", target))
     End Sub
@@ -112,6 +117,7 @@ Public Class CmdTests
         Assert.EndsWith("act=TrackbackMng", admin.Location("Cmd.aspx?act=TrackbackDel&id=" & tb & "&log_id=" & article))
         Assert.EndsWith("act=TagMng", admin.Location("Cmd.aspx?act=TagDel&id=" & tag))
         Assert.EndsWith("act=KeywordMng", admin.Location("Cmd.aspx?act=KeywordDel&id=" & keyword))
+        Assert.EndsWith("errorid=33", admin.Location("ADMIN/EditKeyword.aspx?id=" & keyword))
         Assert.EndsWith("act=UserMng", admin.Location("Cmd.aspx?act=UserDel&id=" & user))
         Assert.Equal(0L, blog.Exec("SELECT (SELECT COUNT(*) FROM blog_TrackBack WHERE log_ID=@p0) + (SELECT COUNT(*) FROM blog_TagArticle WHERE log_ID=@p0) + (SELECT COUNT(*) FROM blog_Keyword WHERE key_ID=@p2) + (SELECT COUNT(*) FROM blog_Article WHERE log_ID=@p0) + (SELECT COUNT(*) FROM blog_Member WHERE mem_ID=@p1)", article, user, keyword))
     End Sub

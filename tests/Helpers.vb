@@ -166,6 +166,19 @@ Public Module HttpText
         Return client.GetStringAsync(path).Result
     End Function
 
+    ''' <summary>Reads the verification code stored under name, digit by digit, from the images Validcode.aspx draws.</summary>
+    <Runtime.CompilerServices.Extension()>
+    Public Function ShownCode(ByVal client As HttpClient, ByVal name As String) As String
+        Dim code As String = ""
+        For i As Integer = 1 To 4
+            Dim digit As String = Convert.ToBase64String(client.GetByteArrayAsync("Validcode.aspx?name=" & name & "&id=" & i).Result)
+            For d As Integer = 0 To 9
+                If Convert.ToBase64String(VerificationCodeImage.GifImage(d)) = digit Then code &= d
+            Next
+        Next
+        Return code
+    End Function
+
     <Runtime.CompilerServices.Extension()>
     Public Function Location(ByVal client As HttpClient, ByVal path As String) As String
         Return client.GetAsync(path).Result.Headers.Location.ToString()

@@ -25,13 +25,14 @@ Public Class PublicTests
     Public Sub ArticlePageShowsContentCommentNeighboursAndTheCommentForm()
         Dim cate As Integer = blog.NewCategory("read")
         Dim before As Integer = blog.NewArticle("Before", "b", cate)
-        Dim id As Integer = blog.NewArticle("Read me", "The [b]body[/b]", cate)
+        Dim id As Integer = blog.NewArticle("Read me", "The [b]body[/b] [IMG_RIGHT=9,one]1.png[/IMG_RIGHT] and [IMG_RIGHT=9,two]2.png[/IMG_RIGHT]", cate)
         Dim after As Integer = blog.NewArticle("After", "a", cate)
         blog.Exec("INSERT INTO blog_Comment (log_ID, comm_AuthorID, comm_Author, comm_Content, comm_Email, comm_HomePage, comm_PostTime) VALUES (@p0, 0, 'reader', 'Well said', 'r@example.com', '', '2026-12-02 10:00:00')", id)
         Dim client = blog.Client()
         For Each page As String In {"View.aspx?id=" & id, "post/" & id & ".aspx"}
             Dim html As String = client.Text(page)
             Assert.Contains("The <b>body</b>", html)
+            Assert.Matches("src=""1.png"" alt=""one"".* and <img .*src=""2.png"" alt=""two""", html)
             Assert.Contains("Well said", html)
             Assert.Contains("<a href=""/post/" & before & ".aspx"">&laquo; Before</a>", html)
             Assert.Contains("<a href=""/post/" & after & ".aspx"">After &raquo;</a>", html)
@@ -89,24 +90,22 @@ Public Class PublicTests
         Dim answer = client.GetAsync("Validcode.aspx?name=commentvalid").Result
         Assert.Equal("image/gif", answer.Content.Headers.ContentType.MediaType)
         Assert.Equal("GIF8", System.Text.Encoding.ASCII.GetString(answer.Content.ReadAsByteArrayAsync().Result, 0, 4))
+        ' a session that has expired has no code to draw
+        Assert.Equal(Net.HttpStatusCode.OK, blog.Client().GetAsync("Validcode.aspx?name=commentvalid").Result.StatusCode)
     End Sub
 
     <Fact>
     Public Sub LoginPageLogsInWithTheCodeShownAndRefusesAnotherCode()
         Dim client = blog.Admin()
         Dim page As String = client.Text("Login.aspx")
-        Dim code As String = ""
-        For i As Integer = 1 To 4
-            Dim digit As String = Convert.ToBase64String(client.GetByteArrayAsync("Validcode.aspx?name=loginvalid&id=" & i).Result)
-            For d As Integer = 0 To 9
-                If Convert.ToBase64String(VerificationCodeImage.GifImage(d)) = digit Then code &= d
-            Next
-        Next
-        Dim submit = Function(checkCode As String) client.Post("Login.aspx", "__VIEWSTATE", Hidden(page, "__VIEWSTATE"),
+        Dim code As String = client.ShownCode("loginvalid")
+        Dim submit = Function(checkCode As String, sender As Net.Http.HttpClient) sender.Post("Login.aspx", "__VIEWSTATE", Hidden(page, "__VIEWSTATE"),
             "__EVENTVALIDATION", Hidden(page, "__EVENTVALIDATION"), "edtUserName", "admin", "edtPassword", "", "cmbSave", "",
             "edtCheckOut", checkCode, "btnPost", "login").Headers.Location.ToString()
-        Assert.EndsWith("Cmd.aspx?act=admin", submit(code))
-        Assert.Contains("ADMIN/Error.aspx?errorid=8", submit("x"))
+        Assert.EndsWith("Cmd.aspx?act=admin", submit(code, client))
+        Assert.Contains("ADMIN/Error.aspx?errorid=8", submit("x", client))
+        ' a browser whose session has expired
+        Assert.Contains("ADMIN/Error.aspx?errorid=8", submit(code, blog.Admin()))
         ' the database holds every password hash that the login cookie carries; neither it nor bin/ is served
         For Each hidden As String In {"App_Data/blog.db", "bin/comgalrefenWSBLog.dll"}
             Assert.Equal(Net.HttpStatusCode.NotFound, client.GetAsync(hidden).Result.StatusCode)

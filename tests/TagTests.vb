@@ -14,6 +14,9 @@ Public Class TagTests
         For Each t As TTag In {a, b, c}
             Assert.True(tm.Post(t, True))
         Next
+        db.Exec("UPDATE blog_Tag SET tag_Order=9 WHERE tag_ID=@p0", c.ID)
+        Dim pages As Integer
+        Assert.Equal(c.ID, tm.GetManagedTagList(1, 1, pages)(0).ID)
         Dim again As New TTag With {.Name = "alpha"}
         Assert.True(tm.Post(again, True))
         Assert.Equal(a.ID, again.ID)

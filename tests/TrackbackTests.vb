@@ -22,6 +22,7 @@ Public Class TrackbackTests
         Assert.Equal("invalid parameter", Refusal(New TTrackback With {.Url = "http://x"}))
         Assert.Equal("none data", Refusal(New TTrackback With {.LogID = a}))
         Assert.Equal("url is long", Refusal(New TTrackback With {.LogID = a, .Url = New String("u"c, 21)}))
+        Assert.Equal("invalid parameter", Refusal(New TTrackback With {.LogID = a, .Url = "ftp://x"}))
         Assert.Equal("name is long", Refusal(New TTrackback With {.LogID = a, .Url = "http://x", .Blog = New String("b"c, 11)}))
         Assert.Equal("title is long", Refusal(New TTrackback With {.LogID = a, .Url = "http://x", .Title = New String("t"c, 21)}))
         Assert.Equal("undiscovered", Refusal(New TTrackback With {.LogID = b + 1, .Url = "http://x"}))

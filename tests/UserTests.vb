@@ -38,6 +38,7 @@ Public Class UserTests
         Assert.True(writer.ID > 0)
         Assert.Throws(Of NotEnoughPowerException)(Function() um.Edit(New TUser With {.ID = writer.ID, .Name = "writer", .Level = 2}, editor))
         Assert.Throws(Of NotEnoughPowerException)(Function() um.Edit(New TUser With {.ID = editor.ID, .Name = "editor", .Level = 1}, editor))
+        Assert.Throws(Of NotEnoughPowerException)(Function() um.Edit(New TUser With {.ID = 1, .Name = "admin", .Level = 3}, editor))
         Assert.True(um.Edit(New TUser With {.ID = editor.ID, .Name = "editor2", .Level = 2, .Password = ""}, editor))
         Dim stored As New TUser
         um.LoadInfoByID(editor.ID, stored)
