@@ -40,7 +40,7 @@ Public Class AutoSavePanel
             ' when the script runs. This holds only if the panel is inside the server form.
             Me.Page.RegisterStartupScript(myScript, scriptString)
         End If
-
+        MyBase.OnPreRender(e)
     End Sub
 
     Private Function startupScriptBlock() As String
@@ -365,7 +365,7 @@ Public Class AutoSavePanel
         sb.Append("<a href='javascript:savedraft();' style='cursor:hand;background-color:#FFDD3E;'>[" + Me.HintSave + "]</a>&nbsp;"";")
         sb.Append(vbNewLine)
         ' With Interval 60, the first tick shows 59. Ticks follow each second down to 0, and
-        ' the tick after that (ti = -1) saves, so a save happens every 60 seconds.
+        ' the tick after that (ti = -1) saves, so the first save comes after 60 seconds.
         sb.Append("function timer() { ")
         sb.Append("ti=ti-1;")
         sb.Append("var timemsg=document.getElementById(""timemsg"");timemsg.innerHTML = ti+""" + _
@@ -375,9 +375,9 @@ Public Class AutoSavePanel
         sb.Append("if (ti>=0){window.setTimeout(""timer()"", 1000);}else{if (ti<=-1000)")
         sb.Append("{ti=AutoSaveTime;timer();}else{timemsg.innerHTML = """ + Me.HintSaving + _
                 "..."";savedraft")
-        ' savedraft sets ti to -1000, so ti is reset to AutoSaveTime afterwards and timer()
-        ' restarts at once with Interval - 1.
-        sb.Append("();ti=AutoSaveTime;timer();}} }")
+        ' savedraft sets ti to -1000, so ti is reset to AutoSaveTime afterwards, and timer()
+        ' restarts a second later with Interval - 1, leaving the saving hint shown till then.
+        sb.Append("();ti=AutoSaveTime;window.setTimeout(""timer()"", 1000);}} }")
         sb.Append(vbNewLine)
         ' A delay of 0 starts the countdown as soon as the script finishes loading.
         sb.Append("window.setTimeout(""timer()"", 0);")

@@ -56,6 +56,7 @@ Public Class BlogBuilder
 		' The cache holds the category, user and tag arrays with their counts as loaded here, so
 		' counts must be recounted before this call to be current.
 		Me._blogIndex.Save(System.IO.Path.Combine(Me.BlogPath, "CACHE/blogindex.cache"))
+		Return True
 	End Function
 
 	'创建最新的前n条评论呢

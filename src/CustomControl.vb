@@ -239,6 +239,7 @@ Public Class UploadFileDialog
             Dim script As String = getScriptBlock()
             Me.Page.RegisterClientScriptBlock(key, script)
         End If
+        MyBase.OnPreRender(e)
     End Sub
 
     ''' <summary>
@@ -453,7 +454,7 @@ Public Class UploadFileDialog
         s.Append(ControlChars.CrLf)
         s.Append("            $(_sId)['style']['left'] = (document.body.offsetWidth/2 - ($(_sId).offsetWidth / 2)) + 'px';")
         s.Append(ControlChars.CrLf)
-        s.Append("            if ( document.body.offsetHeight > $(_sId)['style']['width'] )")
+        s.Append("            if ( document.body.offsetHeight > $(_sId).offsetHeight )")
         s.Append(ControlChars.CrLf)
         s.Append("            {")
         s.Append(ControlChars.CrLf)
@@ -772,6 +773,7 @@ Public Class TagsInputPannel
             Dim script As String = getScriptBlock()
             Me.Page.RegisterStartupScript(key, script)
         End If
+        MyBase.OnPreRender(e)
     End Sub
 
     Private Function getScriptBlock() As String

@@ -67,8 +67,9 @@ Public Class GlobalCache
 
             ' Checked on every access, so the cached value reflects the file's latest state after
             ' ASP.NET drops the entry on a file change.
-            If context.Cache.Item(cacheKey) IsNot Nothing Then
-                Return CType(context.Cache.Item(cacheKey), BlogIndex)
+            Dim cached As Object = context.Cache.Item(cacheKey)
+            If cached IsNot Nothing Then
+                Return CType(cached, BlogIndex)
             Else
                 Dim strPath As String = IO.Path.Combine(blogPath, "CACHE/blogindex.cache")
 
@@ -98,8 +99,9 @@ Public Class GlobalCache
 
             ' Same pattern as BlogIndex: GUID-prefixed key, reload on file change, and no caching
             ' of a Nothing result.
-            If context.Cache.Item(cacheKey) IsNot Nothing Then
-                Return CType(context.Cache.Item(cacheKey), BlogConfiguration)
+            Dim cached As Object = context.Cache.Item(cacheKey)
+            If cached IsNot Nothing Then
+                Return CType(cached, BlogConfiguration)
             Else
                 Dim strPath As String = IO.Path.Combine(blogPath, "blogconfig.xml")
 
@@ -126,8 +128,9 @@ Public Class GlobalCache
             Dim key As String = blogGuid & "BLOG_MESSAGES"
             ' Same pattern as BlogIndex: GUID-prefixed key, reload on file change, and no caching
             ' of a Nothing result.
-            If context.Cache.Item(key) IsNot Nothing Then
-                Return CType(context.Cache.Item(key), BlogMessages)
+            Dim cached As Object = context.Cache.Item(key)
+            If cached IsNot Nothing Then
+                Return CType(cached, BlogMessages)
             Else
                 Dim strPath As String = IO.Path.Combine(blogPath, "blogmessages.xml")
 
@@ -383,8 +386,10 @@ Public Class GlobalCache
         ' The caller's key is stored under a GUID-prefixed name, but the registry lookup below
         ' uses the bare key.
         Dim key As String = blogGuid & cacheKey
-        If context.Cache.Item(key) IsNot Nothing Then
-            Return context.Cache.Item(key)
+        ' Read once: the entry can be evicted between two reads.
+        Dim cached As Object = context.Cache.Item(key)
+        If cached IsNot Nothing Then
+            Return cached
         Else
             ' The registry is built once per GlobalCache instance and is only consulted on a cache
             ' miss.
@@ -416,7 +421,7 @@ Public Class GlobalCache
                 ' The dependency on the file evicts the entry when the file is edited, so template
                 ' changes show up without a restart.
                 context.Cache.Insert(key, fileContent, New Caching.CacheDependency(fullName))
-                Return context.Cache.Item(key)
+                Return fileContent
             End If
         End If
     End Function

@@ -887,7 +887,7 @@ Public Class PageArticle
 
     Public Function Statistic() As Boolean
         Dim mgr As New ArticleManager
-        mgr.Statistic(Me.ID)
+        Return mgr.Statistic(Me.ID)
     End Function
 
     Private Shared Function Search(ByVal strText As String, ByVal strQuestion As String) As String

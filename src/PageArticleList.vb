@@ -378,9 +378,9 @@ Public Class PageArticleList
             bi = New BlogIndex
         End If
         ' The cache key uses the tag ID, not the name. An unknown or null name leaves the ID at 0,
-        ' so all such requests share one file.
+        ' and its page, titled with that name, is built anew and never cached.
         Dim strFileName As String = IO.Path.Combine(BlogPath, "CACHE/" & getFileNameTime(bi.CreateTime) & "_tag_" & intTagId.ToString & "_page_" & intPage.ToString & ".html")
-        If IO.File.Exists(strFileName) Then
+        If intTagId > 0 AndAlso IO.File.Exists(strFileName) Then
             Me._html = Me.LoadFromFile(strFileName, "utf-8")
             Return True
         End If
@@ -389,7 +389,7 @@ Public Class PageArticleList
         Dim am As New ArticleManager
         Me._articles = am.GetTagArticles(Me.DisplayCount, intPage, intTagId)
         Me.innerExport()
-        Me.SaveToFile(strFileName, _html, "utf-8")
+        If intTagId > 0 Then Me.SaveToFile(strFileName, _html, "utf-8")
         Return True
     End Function
 #End Region

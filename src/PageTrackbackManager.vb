@@ -49,12 +49,14 @@ Friend Class PageTrackbackManager
             For Each tb In trackbacks
                 Response.Write("<tr>")
                 Response.Write("<td>" & tb.ID & "</td>")
-                Response.Write("<td><a title=""" & tb.Title & """ target=""_blank"" href=""" & tb.Url & """>" & Server.HtmlEncode(tb.Blog) & "</a></td>")
-                Response.Write("<td><a href=""" & Page.BlogRootUrl & "View.aspx?id=" & tb.LogID & "#tb" & tb.ID & """ target=""_blank"">" & Server.HtmlEncode(tb.Title) & "</a></td>")
-                If tb.Excerpt.Length > 18 Then
-                    Response.Write("<td>" & Server.HtmlEncode(tb.Excerpt.Substring(0, 18) + "...") & "</td>")
+                ' The texts were HTML-encoded when the trackback was posted.
+                Response.Write("<td><a title=""" & tb.Title & """ target=""_blank"" href=""" & tb.Url & """>" & tb.Blog & "</a></td>")
+                Response.Write("<td><a href=""" & Page.BlogRootUrl & "View.aspx?id=" & tb.LogID & "#tb" & tb.ID & """ target=""_blank"">" & tb.Title & "</a></td>")
+                Dim excerpt As String = Server.HtmlDecode(tb.Excerpt)
+                If excerpt.Length > 18 Then
+                    Response.Write("<td>" & Server.HtmlEncode(excerpt.Substring(0, 18) + "...") & "</td>")
                 Else
-                    Response.Write("<td>" & Server.HtmlEncode(tb.Excerpt) & "</td>")
+                    Response.Write("<td>" & Server.HtmlEncode(excerpt) & "</td>")
                 End If
                 Response.Write("<td align=""center""><a href=""" & Page.BlogRootUrl & "Cmd.aspx?act=TrackbackDel&id=" & tb.ID & "&log_id=" & tb.LogID & """ onclick='return window.confirm(""" & Messages.MSG_OK_TO_CONTINUE_OR_CANCEL & """);'>[" & Messages.MSG_DELETE & "]</a></td>")
                 Response.Write("</tr>")

@@ -164,6 +164,7 @@ Public Class PageUserManager
 			errMessage = Messages.ERROR_MESSAGES(17)
 			Return False
 		Catch ex As Exception
+			errMessage = ex.Message
 			Return False
 		End Try
 	End Function

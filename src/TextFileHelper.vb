@@ -11,10 +11,12 @@ Public Class TextFileHelper
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Shared Function LoadFromFile(ByVal strFullName As String, ByVal strCharset As String) As String
-        ' Encoding.GetEncoding throws for an unknown charset name. Closing the reader also
-        ' closes the stream. A byte order mark in the file still wins over strCharset.
+        ' Encoding.GetEncoding throws for an unknown charset name, before the file is opened.
+        ' Closing the reader also closes the stream. A byte order mark in the file still wins
+        ' over strCharset.
+        Dim enc As Encoding = Encoding.GetEncoding(strCharset)
         Dim st As Stream = File.OpenRead(strFullName)
-        Dim sr As StreamReader = New StreamReader(st, Encoding.GetEncoding(strCharset))
+        Dim sr As StreamReader = New StreamReader(st, enc)
         Try
             Return sr.ReadToEnd
         Finally

@@ -45,7 +45,9 @@ Public Class VerificationCodeImage
                 y1 = random.Next(myimage.Height)
                 y2 = random.Next(myimage.Height)
 
-                g.DrawLine(New Pen(Color.Silver), x1, y1, x2, y2)
+                Using pen As New Pen(Color.Silver)
+                    g.DrawLine(pen, x1, y1, x2, y2)
+                End Using
             Next
 
             Dim font As Font = New Font("Arial", 12, FontStyle.Bold Or FontStyle.Italic)
@@ -55,6 +57,8 @@ Public Class VerificationCodeImage
             Dim brush As LinearGradientBrush = New LinearGradientBrush(rect, Color.Blue, Color.DarkRed, 1.2F, True)
             ' A 2 px offset keeps the first character clear of the border drawn later.
             g.DrawString(checkCode, font, brush, 2, 2)
+            font.Dispose()
+            brush.Dispose()
 
             'Draw dots at random.
             For i = 0 To 99
@@ -69,7 +73,9 @@ Public Class VerificationCodeImage
             Next
 
             'Draw borderline
-            g.DrawRectangle(New Pen(Color.Silver), 0, 0, myimage.Width - 1, myimage.Height - 1)
+            Using pen As New Pen(Color.Silver)
+                g.DrawRectangle(pen, 0, 0, myimage.Width - 1, myimage.Height - 1)
+            End Using
 
             'save image
             Ms = New MemoryStream

@@ -31,7 +31,7 @@ Public Class View
         ' The comments-only branch needs act=ViewComments and a logid. It writes the comment HTML
         ' and ends the response before any article or verification code is built.
         If (Request.QueryString("act") Is Nothing = False And Request.QueryString("act") = "ViewComments" AndAlso Request.QueryString("logid") Is Nothing = False) Then
-            logid = Request.QueryString("logid")
+            If IsNumeric(Request.QueryString("logid")) Then logid = Request.QueryString("logid")
             Dim pcmTemp As PageCommentManager = New PageCommentManager(Me.BlogContext)
             Response.Write(pcmTemp.GetHtmlComments(logid))
             Response.End()

@@ -226,8 +226,9 @@ Public Class PageTrackback
     Public Shadows ReadOnly Property HtmlExcerpt() As [String]
         Get
             ' The template tags for content, name, url and title sit on these encoded members, so
-            ' templates receive those values only in HTML-encoded form.
-            Return BlogContext.HttpContext.Server.HtmlEncode(Me.Excerpt)
+            ' templates receive those values only in HTML-encoded form, and once: posting has
+            ' encoded them already.
+            Return BlogContext.HttpContext.Server.HtmlEncode(BlogContext.HttpContext.Server.HtmlDecode(Me.Excerpt))
         End Get
     End Property
 
@@ -237,7 +238,7 @@ Public Class PageTrackback
     <HtmlExportTemplateItem("<#article/trackback/name#>")> _
     Public Shadows ReadOnly Property HtmlBlog() As [String]
         Get
-            Return BlogContext.HttpContext.Server.HtmlEncode(Me.Blog)
+            Return BlogContext.HttpContext.Server.HtmlEncode(BlogContext.HttpContext.Server.HtmlDecode(Me.Blog))
         End Get
     End Property
 
@@ -247,7 +248,7 @@ Public Class PageTrackback
     <HtmlExportTemplateItem("<#article/trackback/url#>")> _
     Public Shadows ReadOnly Property HtmlUrl() As [String]
         Get
-            Return BlogContext.HttpContext.Server.HtmlEncode(Me.Url)
+            Return BlogContext.HttpContext.Server.HtmlEncode(BlogContext.HttpContext.Server.HtmlDecode(Me.Url))
         End Get
     End Property
 
@@ -257,7 +258,7 @@ Public Class PageTrackback
     <HtmlExportTemplateItem("<#article/trackback/title#>")> _
     Public Shadows ReadOnly Property HtmlTitle() As [String]
         Get
-            Return BlogContext.HttpContext.Server.HtmlEncode(Me.Title)
+            Return BlogContext.HttpContext.Server.HtmlEncode(BlogContext.HttpContext.Server.HtmlDecode(Me.Title))
         End Get
     End Property
 

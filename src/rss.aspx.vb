@@ -33,8 +33,9 @@ Public Class Rss
         ' Keys are checked in the order cate, tagsID, map. The first one present wins.
         If IsNothing(Request.QueryString("cate")) = False Then
             'RSS
-            itemId = Request.QueryString("cate")
-            ' Id 0 serves the prebuilt rss.xml instead of building a category feed.
+            If IsNumeric(Request.QueryString("cate")) Then itemId = Request.QueryString("cate")
+            ' Id 0, or one that is not a number, serves the prebuilt rss.xml instead of building a
+            ' category feed.
             If (itemId = 0) Then
                 Response.Write(Me.LoadFromFile(System.IO.Path.Combine(Me.BlogPath, "rss.xml"), "utf-8"))
             Else
@@ -44,7 +45,7 @@ Public Class Rss
         ElseIf IsNothing(Request.QueryString("tagsID")) = False Then
             'RSS
 
-            itemId = Request.QueryString("tagsID")
+            If IsNumeric(Request.QueryString("tagsID")) Then itemId = Request.QueryString("tagsID")
             ' As with cate, tag id 0 falls back to rss.xml.
             If (itemId = 0) Then
                 Response.Write(Me.LoadFromFile(System.IO.Path.Combine(Me.BlogPath, "rss.xml"), "utf-8"))

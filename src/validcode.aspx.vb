@@ -34,7 +34,7 @@ Public Class Validcode
         ' stored code, and the digit there picks the GIF. For example, code 4821 with id=2 draws
         ' 8.
         If (Request.QueryString("name") Is Nothing = False) And (Request.QueryString("id") Is Nothing = False) Then
-            Response.AddHeader("cache-ctrol", "no-cache")
+            Response.AddHeader("Cache-Control", "no-cache")
             Response.ContentType = "image/gif"
             ' Clearing drops anything already buffered, so only the image bytes are sent.
             Response.Clear()
@@ -53,7 +53,7 @@ Public Class Validcode
 
 
         myImage = VerificationCodeImage.CreateVerificationCodeImage(sVerificationString, "gif")
-        Response.AddHeader("cache-ctrol", "no-cache")
+        Response.AddHeader("Cache-Control", "no-cache")
         Response.ContentType = "image/gif"
         Response.Clear()
         Response.BinaryWrite(myImage)
