@@ -413,7 +413,6 @@ Public Class ArticleManager
     Public Function QueryArticles(ByVal pagesize As Integer, ByVal intPage As Integer, ByVal intCateId As Integer, _
                                   ByVal intAuthorId As Integer, ByVal dtmYearMonth As Object) As TArticle()
 
-        Dim arti As New TArticle
         Dim strWhere As String
         Dim strOrderBy As String
         Dim intStartIndex As Integer

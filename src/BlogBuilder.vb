@@ -61,11 +61,8 @@ Public Class BlogBuilder
 
 	'创建最新的前n条评论呢
 	Public Function BuildHtmlLatestComments() As Boolean
-		Dim _articleManager As New ArticleManager
-
 		Dim _commentManager As New CommentManager
 		Dim commentArray As TComment() = _commentManager.GetOrderedComments(BlogConfig.MSG_COUNT, True)
-		Dim objArticle As TArticle
 		Dim CommentContent As String
 
 		Dim CommentHtml As String = ""
@@ -85,7 +82,6 @@ Public Class BlogBuilder
 				CommentHtml += "<li><a href=""" & New PageUrlManager(Me.BlogContext).GetArticleUrl( _
 					objComment.LogID) & "#cmt" & CStr(objComment.ID) & """ title=""" & CStr(objComment.PostTime) & _
 					" post by " & HttpUtility.HtmlEncode(objComment.Author) & """>" & HttpUtility.HtmlEncode(CommentContent) & "</a></li>"
-				objArticle = Nothing
 			Next
 		End If
 		'save file:INCLUDE/comments.asp
@@ -135,7 +131,6 @@ Public Class BlogBuilder
 	Private Function BuildHtmlMonthArchives() As Boolean
 		Dim liHtml As New StringBuilder
 		Dim sb As String = ""
-		Dim _selectArticleInfo As New ArticleManager
 
 		'按月创建档案
 		'////////////////////////////////////////////////
@@ -177,7 +172,6 @@ Public Class BlogBuilder
 
 	Private Function BuildHtmlCategories() As Boolean
 		Dim _categoryManager As New CategoryManager
-		Dim sb As String = ""
 
 		Dim rootCates As TCategory() = _categoryManager.GetTreeViewCategories()
 		' With no root categories, nothing is written and the previous catalog.asp stays in place.

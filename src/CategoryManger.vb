@@ -121,7 +121,7 @@ Class CategoryManager
             Return False
         End If
 
-        If CType(cate(0), TCategory).Childs IsNot Nothing AndAlso CType(cate(0), TCategory).Childs.Length > 0 Then
+        If cate(0).Childs IsNot Nothing AndAlso cate(0).Childs.Length > 0 Then
             Throw New NotEmptyCategoryException("Category IS NOT empty!")
         End If
 

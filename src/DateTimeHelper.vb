@@ -128,7 +128,6 @@ Public Class DateTimeHelper
     ''' <remarks></remarks>
     Public Shared Function ParseDateForRFC822(ByVal dtmDate As Date, ByVal timezone As String) As String
         Dim strYear As String
-        Dim strMonth As String
         Dim strDay As String
         Dim strHour As String
         Dim strMinute As String

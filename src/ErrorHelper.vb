@@ -11,11 +11,11 @@ Public Class ErrorHelper
         ' A Nothing description omits the description parameter entirely. An empty string still
         ' adds "&description=".
         If description Is Nothing Then
-            r.Redirect(errorPageUrl & "?errorid=" & CStr(id.ToString))
+            r.Redirect(errorPageUrl & "?errorid=" & id.ToString)
         Else
             ' UrlEncode keeps characters such as "&" or "#" in the description from breaking the
             ' query string.
-            r.Redirect(errorPageUrl & "?errorid=" & CStr(id.ToString) & "&description=" & s.UrlEncode(description))
+            r.Redirect(errorPageUrl & "?errorid=" & id.ToString & "&description=" & s.UrlEncode(description))
         End If
     End Sub
 

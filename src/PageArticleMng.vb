@@ -169,7 +169,7 @@ Public Class PageArticleManager
         '//显示分页
         Dim pager As String = ""
         For i = 1 To intTotalPageCount
-            pager += "<a href='../ADMIN/Admin.aspx?act=ArticleMng&amp;page=" & CInt(i) & "&cate=" & Server.UrlEncode(Me.Request("cate")) & "&level=" & Server.UrlEncode(Me.Request("level")) & "&title=" & Escape(Me.Request("title")) & "&time=" & Server.UrlEncode(Me.Request("time")) & "&count=" & Server.UrlEncode(Me.Request("count")) & "'>[" & Replace(Messages.MSG_PAGE_NUMBER, "%s", i.ToString) & "]</a> "
+            pager += "<a href='../ADMIN/Admin.aspx?act=ArticleMng&amp;page=" & i & "&cate=" & Server.UrlEncode(Me.Request("cate")) & "&level=" & Server.UrlEncode(Me.Request("level")) & "&title=" & Escape(Me.Request("title")) & "&time=" & Server.UrlEncode(Me.Request("time")) & "&count=" & Server.UrlEncode(Me.Request("count")) & "'>[" & Replace(Messages.MSG_PAGE_NUMBER, "%s", i.ToString) & "]</a> "
         Next
         Me.Response.Write("<br>" & Messages.MSG_SET_SELECTED_ITEMS_TO & " " & Messages.MSG_CATEGORY & " <select class=""edit"" size=""1"" id=""edtcate"" name=""edtcate"" style=""width:100px;"" ><option value=""-1"">" & Messages.MSG_NOT_CHANGED & "</option> ")
         For Each gArticle In cates
@@ -260,13 +260,12 @@ Public Class Calendar
         '这月最后一天
         Dim d27 As New Date(y, m, 27)
         Dim dC As Date = d27
-        Dim i As Integer, wd As Integer
+        Dim i As Integer
 
 
         For i = 28 To 32
             dC = dC.AddDays(1)
             If dC.Day <> i Then Exit For
-            wd = Weekday(dC)
         Next
         dayEndMonth = i - 1
 

@@ -75,8 +75,6 @@ Friend Class PageTrackbackManager
     End Function
 
     Public Function PostTrackback(ByVal intID As Integer) As Boolean
-        Dim tbm As New TrackbackManager
-
         'Get Form Data
         Dim tb As New TTrackback
         tb.LogID = intID
@@ -117,8 +115,6 @@ Friend Class PageTrackbackManager
 
     Public Function DelTrackback(ByVal intId As Integer, ByVal intLogId As Integer, ByRef errMessage As String) As Boolean
         Dim otbmng As New TrackbackManager
-        Dim mng As New ArticleManager
-
 
         Dim otb As TTrackback
         If Not otbmng.LoadInfoByID(intId, otb) Then

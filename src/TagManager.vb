@@ -51,14 +51,12 @@ Friend Class TagManager
         Dim strCondition As String = ""
         Dim strSort As String = "1=1 ORDER BY [Order] DESC,[Count] DESC,[ID] ASC"
         Dim startIndex As Integer
-        Dim pageSize2 As Integer
         ' startIndex is 1-based. For example, page 2 with pagesize 20 starts at row 21.
         startIndex = (intPage - 1) * pagesize + 1
-        pageSize2 = pagesize
 
         Dim session As ISession = SessionFactory.CreateSession()
 
-        tags = session.Query(GetType(TTag), strSort, startIndex, pageSize2)
+        tags = session.Query(GetType(TTag), strSort, startIndex, pagesize)
         recordCount = session.QueryCount(GetType(TTag), strCondition)
         ' pagesize must be above zero.
         pagecount = CInt(Math.Ceiling(recordCount / pagesize))

@@ -33,11 +33,7 @@ Public Class TextFileHelper
     Public Shared Function LoadFromFile(ByVal strFullName As String) As String
         'StreamReader will try to read the file's BOM,if not any ,will assume tht the file is encoded with system default system!!!!
         Dim sr As StreamReader = New StreamReader(strFullName, Encoding.Default, True)
-        Dim intCodePage As Integer
-        Dim strEncodingName As String
         Try
-            intCodePage = sr.CurrentEncoding.CodePage
-            strEncodingName = sr.CurrentEncoding.EncodingName
             Return sr.ReadToEnd
         Finally
             sr.Close()

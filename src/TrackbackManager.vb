@@ -42,10 +42,9 @@ Friend Class TrackbackManager
         Dim recordCount As Integer
         ' startIndex is 1-based. For example, page 3 with pagesize 10 starts at row 21.
         Dim startIndex As Integer = (intPage - 1) * pagesize + 1
-        Dim pageSize2 As Integer = pagesize
 
         strCondition = condition1 & " ORDER BY [" & tbPKField & "] DESC"
-        tbs = session.QueryByNativeSearchCondition(GetType(TTrackback), strCondition, startIndex, pageSize2)
+        tbs = session.QueryByNativeSearchCondition(GetType(TTrackback), strCondition, startIndex, pagesize)
 
         ' The count reuses condition1 without the ORDER BY, so the page count uses the same author
         ' filter as the rows.

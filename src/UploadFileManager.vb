@@ -107,8 +107,7 @@ Friend Class UploadFileManager : Inherits BusinessRulesBase
         session = SessionFactory.CreateSession
         session.ObjectMaps(GetType(TUploadFile)).IsView = True
         Dim fromNumber As Integer = (intpage - 1) * pagesize + 1
-        Dim tnumber As Integer = pagesize
-        arts = CType(session.Query(GetType(TUploadFile), orderedClause, fromNumber, tnumber), TUploadFile())
+        arts = CType(session.Query(GetType(TUploadFile), orderedClause, fromNumber, pagesize), TUploadFile())
         Dim rc As Integer = session.QueryCount(GetType(TUploadFile), clause)
         pagecount = CInt(Math.Ceiling(rc / pagesize))
 

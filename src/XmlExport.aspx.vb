@@ -95,7 +95,7 @@ Public Class XmlExporter
            If Not childs Is Nothing AndAlso childs.Length > 0 Then
                Dim i As Integer
                For i = 0 To childs.Length - 1
-                   child = CType(childs(i), TArticle)
+                   child = childs(i)
                    nCount += 1
                    sitemap.AddItem(New PageUrlManager(Me.BlogContext).GetArticleUrl(child.ID), child.PostTime, "weekly", "0.8")
                    If nCount = 50000 Or i = childs.Length - 1 Then

@@ -49,7 +49,6 @@ Public Class Validcode
 
         ' Without an id, the whole code is drawn as one GIF.
         Dim myImage() As Byte
-        Dim myvcImg As VerificationCodeImage = New VerificationCodeImage
 
 
         myImage = VerificationCodeImage.CreateVerificationCodeImage(sVerificationString, "gif")
