@@ -200,10 +200,8 @@ Public Class ArticleManager
         If (articles Is Nothing OrElse articles.Length <= 0) Then
             Return New String() {}
         End If
-        ' Despite its name, dtmFirstArticle holds the first day of the newest article's month, and
-        ' dtmLatestArticle below holds the oldest one's.
-        dtmFirstArticle = articles(0).PostTime
-        dtmFirstArticle = New DateTime(dtmFirstArticle.Year, dtmFirstArticle.Month, 1)
+        dtmLatestArticle = articles(0).PostTime
+        dtmLatestArticle = New DateTime(dtmLatestArticle.Year, dtmLatestArticle.Month, 1)
 
         ' 找到发表的第一篇文章
         strCriteria = "([Level]>1) ORDER BY [PostTime] ASC"
@@ -211,13 +209,13 @@ Public Class ArticleManager
         If (articles Is Nothing OrElse articles.Length <= 0) Then
             Return New String() {}
         End If
-        dtmLatestArticle = articles(0).PostTime
-        dtmLatestArticle = New DateTime(dtmLatestArticle.Year, dtmLatestArticle.Month, 1)
+        dtmFirstArticle = articles(0).PostTime
+        dtmFirstArticle = New DateTime(dtmFirstArticle.Year, dtmFirstArticle.Month, 1)
 
-        dtm = dtmLatestArticle
+        dtm = dtmFirstArticle
         ' Builds one "year-month" entry per month, oldest first, with no leading zero on the
         ' month, including months with no articles; those are dropped by the count below.
-        While (dtm <= dtmFirstArticle)
+        While (dtm <= dtmLatestArticle)
             ml.Add(dtm.Year.ToString() + "-" + dtm.Month.ToString())
             dtm = dtm.AddMonths(1)
         End While

@@ -39,7 +39,6 @@ Public Class EditComment
 
     Private Sub InitForm(ByVal intID As Integer)
         Dim objComment As New TComment
-        Dim objLog As New TArticle
         Dim objCommentMng As New CommentManager
         Dim objLogMng As New ArticleManager
 
@@ -50,10 +49,10 @@ Public Class EditComment
             LabelHomepage.Text = Messages.MSG_WEBSITE_URL
             LabelContent.Text = Messages.MSG_CONTENT & "(*)(" & Messages.MSG_COMMENT_MAX_LENGTH & ":" & BlogConfig.CONTENT_MAX & ")"
 
-            Dim objLog2 As New TArticle
-            If objLogMng.LoadInfoByID(objComment.LogID, objLog2) Then
+            Dim objLog As New TArticle
+            If objLogMng.LoadInfoByID(objComment.LogID, objLog) Then
                 If objComment.AuthorID = Me.CurrentUser.ID Or _
-                objLog2.AuthorID = Me.CurrentUser.ID Or _
+                objLog.AuthorID = Me.CurrentUser.ID Or _
                 CheckRights("Root") Then
                     '可以修改此评论
 
@@ -65,7 +64,7 @@ Public Class EditComment
                 ShowError(9)
             End If
 
-            LabelTitle.Text = Messages.MSG_EDIT & Messages.MSG_COMMENT & "(" & objLog2.Title & ")"
+            LabelTitle.Text = Messages.MSG_EDIT & Messages.MSG_COMMENT & "(" & objLog.Title & ")"
             inpCommentID.Value = objComment.ID.ToString
             inpLogID.Value = objComment.LogID.ToString
             inpName.Value = objComment.Author

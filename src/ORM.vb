@@ -33,8 +33,8 @@ Public Class ORM
         ' "dbType" must be present in appSettings, or ToUpper fails inside the shared
         ' constructor and ORM cannot be initialised. The comparison ignores case, and any
         ' value other than ACCESS selects Oracle.
-        Dim a As String = ConfigurationSettings.AppSettings.Get("dbType").ToUpper
-        If a = "ACCESS" Then
+        Dim dbType As String = ConfigurationSettings.AppSettings.Get("dbType").ToUpper
+        If dbType = "ACCESS" Then
             _sessionFactory.FactoryType = SessionFactoryTypes.AccessOleDb
             _sessionFactory.ConnectionString = ConfigurationSettings.AppSettings.Get("dataConn")
 

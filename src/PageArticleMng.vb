@@ -117,12 +117,12 @@ Public Class PageArticleManager
         Dim i As Integer, flgCanRootAll As Boolean
         Dim aM As ArticleManager
         Dim aArticles As TArticle(), aArticle As TArticle
-        Dim gArticle As TCategory
+        Dim aCategory As TCategory
 
-        For Each gArticle In cates
-            If Not IsNothing(gArticle) Then
-                Me.Response.Write("<option value=""" & gArticle.ID & """ ")
-                Me.Response.Write(">" & Server.HtmlEncode(gArticle.Name) & "</option>")
+        For Each aCategory In cates
+            If Not IsNothing(aCategory) Then
+                Me.Response.Write("<option value=""" & aCategory.ID & """ ")
+                Me.Response.Write(">" & Server.HtmlEncode(aCategory.Name) & "</option>")
             End If
         Next
         Me.Response.Write("</select> ")
@@ -172,10 +172,10 @@ Public Class PageArticleManager
             pager += "<a href='../ADMIN/Admin.aspx?act=ArticleMng&amp;page=" & i & "&cate=" & Server.UrlEncode(Me.Request("cate")) & "&level=" & Server.UrlEncode(Me.Request("level")) & "&title=" & Escape(Me.Request("title")) & "&time=" & Server.UrlEncode(Me.Request("time")) & "&count=" & Server.UrlEncode(Me.Request("count")) & "'>[" & Replace(Messages.MSG_PAGE_NUMBER, "%s", i.ToString) & "]</a> "
         Next
         Me.Response.Write("<br>" & Messages.MSG_SET_SELECTED_ITEMS_TO & " " & Messages.MSG_CATEGORY & " <select class=""edit"" size=""1"" id=""edtcate"" name=""edtcate"" style=""width:100px;"" ><option value=""-1"">" & Messages.MSG_NOT_CHANGED & "</option> ")
-        For Each gArticle In cates
-            If Not IsNothing(gArticle) Then
-                Me.Response.Write("<option value=""" & gArticle.ID & """ ")
-                Me.Response.Write(">" & Server.HtmlEncode(gArticle.Name) & "</option>")
+        For Each aCategory In cates
+            If Not IsNothing(aCategory) Then
+                Me.Response.Write("<option value=""" & aCategory.ID & """ ")
+                Me.Response.Write(">" & Server.HtmlEncode(aCategory.Name) & "</option>")
             End If
         Next
         Me.Response.Write("</select> ")

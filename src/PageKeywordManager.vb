@@ -12,9 +12,9 @@ Public Class PageKeywordManager
     End Sub
 
     Public Function DelKeyword(ByVal intId As Integer, ByRef errMessage As String) As Boolean
-        Dim logmng As New KeywordManager()
+        Dim keywordMng As New KeywordManager()
         Try
-            If logmng.Del(intId) Then
+            If keywordMng.Del(intId) Then
                 Return True
             Else
                 Return False

@@ -147,8 +147,8 @@ Friend Class UploadFileManager : Inherits BusinessRulesBase
         upfile.PostTime = System.DateTime.Now
         Dim clause As String = "FileName='" & Replace(upfile.FileName, "'", "''") & "'"
         Dim session As ISession = SessionFactory.CreateSession
-        Dim as1() As TUploadFile = CType(session.Query(GetType(TUploadFile), clause), TUploadFile())
-        If as1.Length >= 1 Then upfile.ID = as1(0).ID
+        Dim files() As TUploadFile = CType(session.Query(GetType(TUploadFile), clause), TUploadFile())
+        If files.Length >= 1 Then upfile.ID = files(0).ID
         session.Save(upfile)
         session.Execute()
         Return True
