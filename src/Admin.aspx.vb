@@ -30,7 +30,7 @@ Public Class Admin
         Dim act As String = Request.QueryString("act")
         ' A missing "act" reaches CheckRights as Nothing. The title is set only after the
         ' check.
-        If CheckRights(act) = False Then ShowError(6)
+        If CheckRights(act) = False Then ShowError(ErrorType.NoRights)
 
         Me.PageTitle = Me.BlogTitle & Messages.MSG_TITLE_SEPARATOR & Messages.MSG_ADMIN
     End Sub

@@ -22,7 +22,7 @@ Public Class Cmd
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Response.Buffer = True
         Dim act As String = Request.QueryString("act")
-        If CheckRights(act) = False Then ShowError(6)
+        If CheckRights(act) = False Then ShowError(ErrorType.NoRights)
 
         Dim id As Integer = StringHelper.FilterInt(Request.QueryString("id"))
         Dim logId As Integer = StringHelper.FilterInt(Request.QueryString("log_id"))
@@ -146,7 +146,7 @@ Public Class Cmd
                     Return False
                 End If
                 If article.AuthorID <> CurrentUser.ID AndAlso Not CheckRights("Root") Then
-                    errMessage = Messages.ERROR_MESSAGES(6)
+                    errMessage = Messages.ERROR_MESSAGES(ErrorType.NoRights)
                     Return False
                 End If
                 If cate <> -1 Then article.CateID = cate

@@ -78,7 +78,7 @@ Public Class EditArticle
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Response.Buffer = True
         If Not CheckRights("ArticleEdt") Then
-            ShowError(6)
+            ShowError(ErrorType.NoRights)
         End If
         If Not Request.Item("type") Is Nothing Then
             If Not Request.Item("type").Trim = "" Then
@@ -122,7 +122,7 @@ Public Class EditArticle
                     ' Editing another author's article also requires the Root right.
                     If article.AuthorID <> CurrentUser.ID Then
                         If Not CheckRights("Root") Then
-                            ShowError(6)
+                            ShowError(ErrorType.NoRights)
                         End If
                     End If
                 Else
@@ -621,7 +621,7 @@ Public Class EditArticle
             If existing.LoadInfoByID(postedID) Then
                 If existing.AuthorID <> CurrentUser.ID Then
                     If Not CheckRights("Root") Then
-                        ShowError(6)
+                        ShowError(ErrorType.NoRights)
                         Exit Sub
                     End If
                 End If

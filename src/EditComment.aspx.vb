@@ -23,7 +23,7 @@ Public Class EditComment
         '在此处放置用户代码以初始化页面
         '检查用户是否有“编辑评论”的权利
         If CheckRights("CommentEdt") = False Then
-            ShowError(6)
+            ShowError(ErrorType.NoRights)
         End If
 
         '显示控件
@@ -91,7 +91,7 @@ Public Class EditComment
             ShowError(9)
         End If
         If Not (c.AuthorID = Me.CurrentUser.ID Or objLog.AuthorID = Me.CurrentUser.ID Or CheckRights("Root")) Then
-            ShowError(6)
+            ShowError(ErrorType.NoRights)
         End If
         c.Author = inpName.Value
         c.Content = Request(inpArticle.ClientID)

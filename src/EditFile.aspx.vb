@@ -23,7 +23,7 @@ Public Class EditFile
         CheckReference("")
         Dim strCommand As String = "EditFile"
         If CheckRights(strCommand) = False Then
-            ShowError(6)
+            ShowError(ErrorType.NoRights)
         End If
         PageTitle = BlogTitle & Messages.MSG_TITLE_SEPARATOR & Messages.MSG_ADMIN
         If Request.QueryString("Del") IsNot Nothing Then
@@ -96,7 +96,7 @@ Public Class EditFile
         End If
         Dim filepath As String = IO.Path.GetFullPath(IO.Path.Combine(basePath, path))
         If Not filepath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase) Then
-            ShowError(6)
+            ShowError(ErrorType.NoRights)
             Return String.Empty
         End If
         Return filepath

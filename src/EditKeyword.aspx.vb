@@ -24,7 +24,7 @@ Public Class EditKeyword
         '在此处放置用户代码以初始化页面
         CheckReference("")
         If CheckRights("KeywordEdt") = False Then
-            ShowError(6)
+            ShowError(ErrorType.NoRights)
         End If
 
         '注册创建帖子的客户端代码

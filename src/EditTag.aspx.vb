@@ -35,7 +35,7 @@ Public Class EditTag
         CheckReference("")
         '完全訪問控制
         If Not CheckRights("TagEdt") Then
-            ShowError(6)
+            ShowError(ErrorType.NoRights)
         End If
         key = "EditTagScriptSupport"
         If Not Page.IsClientScriptBlockRegistered(key) Then

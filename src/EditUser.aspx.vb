@@ -40,7 +40,7 @@ Public Class EditUser
         CheckReference("")
         '完全訪問控制
         If Not CheckRights("UserEdt") Then
-            ShowError(6)
+            ShowError(ErrorType.NoRights)
         End If
         key = "EditUserScriptSupport"
         If Not Page.IsClientScriptBlockRegistered(key) Then
@@ -59,7 +59,7 @@ Public Class EditUser
                     ShowError(16)
                 Else
                     If userInfo.ID <> CurrentUser.ID And Not CheckRights("Root") Then
-                        ShowError(6)
+                        ShowError(ErrorType.NoRights)
                     End If
                 End If
             End If
@@ -176,7 +176,7 @@ Public Class EditUser
         modifyUser.Email = edtEmail.Value
         modifyUser.Homepage = edtHomepage.Value
         If Not (modifyUser.ID = CurrentUser.ID Or CheckRights("Root")) Then
-            ShowError(6)
+            ShowError(ErrorType.NoRights)
             Exit Sub
         End If
         um = New PageUserManager(BlogContext)

@@ -19,7 +19,7 @@ Public Class PageArticleManager
             Dim la As New PageArticle(Me.BlogContext)
             If la.LoadInfoByID(CInt(id)) Then
                 If (la.AuthorID <> Me.CurrentUser.ID) AndAlso (Not Me.Page.CheckRights("Root")) Then
-                    errMessage = Messages.ERROR_MESSAGES(6)
+                    errMessage = Messages.ERROR_MESSAGES(ErrorType.NoRights)
                     Return False
                 End If
             Else
@@ -83,7 +83,7 @@ Public Class PageArticleManager
             Dim la As New PageArticle(Me.BlogContext)
             If la.LoadInfoByID(intID) Then
                 If (la.AuthorID <> Me.CurrentUser.ID) And (Not Me.Page.CheckRights("Root")) Then
-                    errMessage = Messages.ERROR_MESSAGES(6)
+                    errMessage = Messages.ERROR_MESSAGES(ErrorType.NoRights)
                     Return False
                 Else
                     p = la

@@ -269,7 +269,7 @@ Friend Class PageCommentManager
 			Dim am As ArticleManager = New ArticleManager()
 			If am.LoadInfoByID(co.LogID, ca) Then
 				If Not (co.AuthorID = CurrentUser.ID Or ca.AuthorID = CurrentUser.ID Or Page.CheckRights("Root")) Then
-					errMessage = Messages.ERROR_MESSAGES(6)
+					errMessage = Messages.ERROR_MESSAGES(ErrorType.NoRights)
 					Return False
 				End If
 			Else

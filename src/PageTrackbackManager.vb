@@ -124,7 +124,7 @@ Friend Class PageTrackbackManager
         Dim owl As New PageArticle(BlogContext)
         If owl.LoadInfoByID(otb.LogID) Then
             If Not (owl.AuthorID = CurrentUser.ID Or Page.CheckRights("Root")) Then
-                errMessage = Me.Messages.ERROR_MESSAGES(6)
+                errMessage = Me.Messages.ERROR_MESSAGES(ErrorType.NoRights)
                 Return False
             End If
         Else

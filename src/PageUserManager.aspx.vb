@@ -158,7 +158,7 @@ Public Class PageUserManager
 				Return False
 			End If
 		Catch e As NotEnoughPowerException
-			errMessage = Messages.ERROR_MESSAGES(6)
+			errMessage = Messages.ERROR_MESSAGES(ErrorType.NoRights)
 			Return False
 		Catch err As DeleteUserException
 			errMessage = Messages.ERROR_MESSAGES(17)

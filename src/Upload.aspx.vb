@@ -26,7 +26,7 @@ Public Class Upload
     ''' </summary>
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Response.Buffer = True
-        If Not CheckRights("FileUpload") Then ShowError(6)
+        If Not CheckRights("FileUpload") Then ShowError(ErrorType.NoRights)
 
         Dim upfile As New PageUploadFile
         upfile.UploadType = "Form"

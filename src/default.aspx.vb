@@ -66,7 +66,7 @@ Public Class View
 
             If (article.Level = 2 AndAlso Me.CheckRights("Root") = False) Then
                 If (article.AuthorID <> Me.CurrentUser.ID) Then
-                    Me.ShowError(6)
+                    Me.ShowError(ErrorType.NoRights)
                 End If
             End If
             article.Build()

@@ -24,7 +24,7 @@ Public Class Search
 
         ' Searching needs the Search right. Without it, error 6 is shown.
         If (Me.CheckRights("Search") = False) Then
-            Me.ShowError(6)
+            Me.ShowError(ErrorType.NoRights)
         End If
 
         ' q is Nothing when the query has no q key.
