@@ -289,14 +289,14 @@ Public Class BlogMessages
     <HtmlExportTemplateItem("<#ZC_MSG242#>")> Public MSG_ARTICLE_PAGE_SHOW_VIEW_COUNT As String = "※日志页显示文章阅读统计"
     <HtmlExportTemplateItem("<#ZC_MSG243#>")> Public MSG_HOMEPAGE_SHOW_TOTAL_VIEW_COUNT As String = "※首页显示全局阅读统计"
     <HtmlExportTemplateItem("<#ZC_MSG244#>")> Public MSG_IMAGE_MAX_WIDTH2 As String = "※超过此尺寸的图片自动缩小到该尺寸(单位:像素)"
-    ''' <summary>
-    ''' Keep the %s. It is where the name used in the comment goes.
-    ''' </summary>
     <HtmlExportTemplateItem("<#ZC_MSG245#>")> Public MSG_STICKY2 As String = "[置顶]"
     <HtmlExportTemplateItem("<#ZC_MSG246#>")> Public MSG_SYSTEM_HINT_MESSAGE As String = "系统提示信息"
     <HtmlExportTemplateItem("<#ZC_MSG247#>")> Public MSG_MULTI_POST_IN_TOO_SHORT_TIME As String = "请勿在短时间内多次发送信息"
     <HtmlExportTemplateItem("<#ZC_MSG248#>")> Public MSG_WAIT_SECONDS_TO_POST_COMMENT As String = "您需要耐心等待 %s 秒，就可以发表评论了."
     <HtmlExportTemplateItem("<#ZC_MSG249#>")> Public MSG_INCORRECT_VERIFICATION_CODE As String = "验证码错误，请仔细输入"
+    ''' <summary>
+    ''' Keep the %s. It is where the name used in the comment goes.
+    ''' </summary>
     <HtmlExportTemplateItem("<#ZC_MSG250#>")> Public MSG_LOGIN_TO_POST_COMMENT2 As String = "要用 %s 这个名字发表评论要先登录哦!"
     ''' <summary>
     ''' Like ZC_MSG019, this field carries its key as its name. Do not rename it to match the
@@ -319,14 +319,14 @@ Public Class BlogMessages
     <HtmlExportTemplateItem("<#ZC_MSG265#>")> Public MSG_AUTO_SAVE_RESTOR_CONFIRM As String = "你确认要恢复么?"
     <HtmlExportTemplateItem("<#ZC_MSG266#>")> Public MSG_RESTORED As String = "已恢复"
     <HtmlExportTemplateItem("<#ZC_MSG267#>")> Public MSG_RESTORE As String = "恢复"
-    ''' <summary>
-    ''' Keep the %s. The copied address is inserted there, and the same holds for the next field.
-    ''' </summary>
     <HtmlExportTemplateItem("<#ZC_MSG268#>")> Public MSG_AUTO_SAVE_AFTER_SECONDS As String = "秒后自动保存"
     <HtmlExportTemplateItem("<#ZC_MSG269#>")> Public MSG_SAVING As String = "正在保存"
     <HtmlExportTemplateItem("<#ZC_MSG270#>")> Public MSG_USE_STATIC_COMMENTS As String = "※启用评论静态显示，关闭评论动态显示"
     <HtmlExportTemplateItem("<#ZC_MSG271#>")> Public MSG_TRACKBACK_URL As String = "引用通告"
     <HtmlExportTemplateItem("<#ZC_MSG272#>")> Public MSG_COMMENTS_RSS_URL As String = "评论订阅"
+    ''' <summary>
+    ''' Keep the %s. The copied address is inserted there, and the same holds for the next field.
+    ''' </summary>
     <HtmlExportTemplateItem("<#ZC_MSG273#>")> Public MSG_TRACKBACK_URL_COPYED As String = "该日志的引用通告地址%s已经成功复制到您的剪贴板"
     <HtmlExportTemplateItem("<#ZC_MSG274#>")> Public MSG_COMMENTS_RSS_URL_COPYED As String = "该日志的评论订阅地址%s已经成功复制到您的剪贴板"
     <HtmlExportTemplateItem("<#ZC_MSG275#>")> Public MSG_UPDATE_SUCCESS As String = "升级成功"

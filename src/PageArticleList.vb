@@ -427,7 +427,7 @@ Public Class PageArticleList
             bi = New BlogIndex
         End If
         Dim strFileName As String = IO.Path.Combine(BlogPath, "CACHE/" & getFileNameTime(bi.CreateTime) & "_default_" & articleExportType.ToString & "_page_" & intPage.ToString & ".html")
-        ' This is the only builder that sets _currentPage before the cache check. On a hit in the
+        ' Like BuildTagArticles, this sets _currentPage before the cache check. On a hit in the
         ' other builders, the list fields keep their defaults and only Html is set.
         Me._currentPage = intPage
         If IO.File.Exists(strFileName) Then
